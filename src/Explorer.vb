@@ -1,0 +1,18 @@
+Imports PrideTor = Team.PrideTor
+Imports Office = Microsoft.Office.Core
+Imports OutlookEx = Microsoft.Office.Interop.Outlook
+Imports PrideTorOutlook = Team.PrideTor.Outlook
+
+Partial Friend Class ThisApp
+   Partial Friend Class Explorer
+      Implements ThisApp.IQCWindow
+      Implements PrideTor.IOutlookWindow
+
+      Private _VbExplorer As PrideTorOutlook.Explorer
+      Private _QCCtrl As QCCtrl
+      Private _IgnoreViewSwitch As Boolean
+      Private _ItemRemoved As Boolean
+
+   End Class
+
+End Class
