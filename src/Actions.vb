@@ -1,4 +1,4 @@
-Imports PrideTor
+Imports CategoryManager.PrideTor
 
 ''' <summary>
 ''' Undo/redo history of at most 50 steps; each step is a Collection of Action objects. _Pos counts

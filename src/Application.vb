@@ -1,4 +1,4 @@
-Imports PrideTor
+Imports CategoryManager.PrideTor
 
 ''' <summary>
 ''' Owns the category data, the undo/redo history, the sync helper and the open dialogs for the
@@ -37,7 +37,7 @@ Friend Class Application
   Friend Sub ReadMasterlist(ByVal doUpdateGroups As Boolean)
     Try
       ' A missing edit lock is only logged. The reload still runs.
-      If _Categories.IsLockEdit = False Then Throw New Exceptions.CategoriesLockMissingException(Nothing)
+      If _Categories.IsLockEdit = False Then Throw New ThisApp.Exceptions.CategoriesLockMissingException(Nothing)
     Catch ex As Exception
       Log.WriteMsg(ex)
     End Try
@@ -84,7 +84,7 @@ Friend Class Application
 #Region "Undo / Redo"
   Friend Sub Redo()
     Try
-      If Categories.IsLockEdit = False Then Throw New Exceptions.CategoriesLockMissingException(Nothing)
+      If Categories.IsLockEdit = False Then Throw New ThisApp.Exceptions.CategoriesLockMissingException(Nothing)
     Catch ex As Exception
       Log.WriteMsg(ex)
     End Try
@@ -180,7 +180,7 @@ Friend Class Application
 
   Friend Sub Undo()
     Try
-      If Categories.IsLockEdit = False Then Throw New Exceptions.CategoriesLockMissingException(Nothing)
+      If Categories.IsLockEdit = False Then Throw New ThisApp.Exceptions.CategoriesLockMissingException(Nothing)
     Catch ex As Exception
       Log.WriteMsg(ex)
     End Try

@@ -229,7 +229,7 @@ Friend Class CategoryGroups
             End Select
         Next
         If sl.HasChangedCategoryGroups Then
-            Dim sh As sync.SyncHelper = app.SyncHelper
+            Dim sh As SyncHelper = app.SyncHelper
             sh.SaveLocalCategoryGroups(Me)
             For i = 1 To Me.Count
                 grp = Me.Item(i)
@@ -271,7 +271,7 @@ Friend Class CategoryGroups
         edg = ImportedSyncLists.EditedCategoryGroups
         deg = ImportedSyncLists.DeletedCategoryGroups
         If ImportedSyncLists.HasChangedCategoryGroups Then
-            Dim sh As sync.SyncHelper = app.SyncHelper
+            Dim sh As SyncHelper = app.SyncHelper
             sh.SaveLocalCategoryGroups(ImportedSyncLists.ImportFileCategoryGroups)
             ImportedSyncLists.NewGroups.CopyFrom(ImportedSyncLists.ImportFileCategoryGroups)
         End If

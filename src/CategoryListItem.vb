@@ -215,6 +215,7 @@ Friend Class CategoryListItem
         Edited
         Deleted
         MinorChange
+        SuperDelete
     End Enum
 
     ''' <summary>

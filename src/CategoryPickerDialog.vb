@@ -1,4 +1,3 @@
-Imports PrideTor.ErrorHandling
 
 Friend Class CategoryPickerDialog
     Implements PrideTor.IControlResource
@@ -13,7 +12,7 @@ Friend Class CategoryPickerDialog
 
     ' Registriert die Controls, die ein Grid darstellen und vergrößert/verkleinert werden
     ' sollen.
-    Friend ReadOnly Property FlexGrids() As Windows.Forms.Control()
+    Friend ReadOnly Property FlexGrids() As Windows.Forms.Control() Implements PrideTor.IFormSize.FlexGrids
         Get
             Return Nothing
         End Get
@@ -464,7 +463,7 @@ Friend Class CategoryPickerDialog
 #End Region
 
 #Region " IFormsize "
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular, PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

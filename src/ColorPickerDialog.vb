@@ -302,7 +302,7 @@ Friend Class ColorPickerDialog
         End Try
     End Sub
 
-    Private Sub Dialog_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub Dialog_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         _isLoaded = False
     End Sub
 
@@ -312,7 +312,7 @@ Friend Class ColorPickerDialog
 #End Region
 
 #Region "Form resources"
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

@@ -2,7 +2,7 @@
 ''' Office finds and creates this add-in through these COM GUIDs, so changing any of them makes it a
 ''' different COM class that needs registering again.
 ''' </summary>
-<ComClass(Connect.ClassId, Connect.InterfaceId, Connect.EventsId)> _
+<ComClass(Connect.ClassId, Connect.InterfaceId, Connect.EventsId), System.Runtime.InteropServices.ProgId("CategoryManager.Connect")> _
 Public Class Connect
     Implements Extensibility.IDTExtensibility2
     Implements Microsoft.Office.Core.ICustomTaskPaneConsumer
@@ -157,7 +157,7 @@ Public Class Connect
         End Try
     End Sub
 
-    Public Sub ToggleButtonClick(ByVal Control As Microsoft.Office.Core.IRibbonControl, ByRef pressed As Object)
+    Public Sub ToggleButtonClick(ByVal Control As Microsoft.Office.Core.IRibbonControl, ByRef pressed As Boolean)
         Try
             ThisApp.Menu.ToggleButtonClick(Control, pressed)
         Catch ex As Exception
@@ -218,7 +218,7 @@ Public Class Connect
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
             MsgBox(ex.Message, MsgBoxStyle.Information)
-            Return False
+            Return ""
         End Try
     End Function
 End Class

@@ -1,4 +1,4 @@
-Imports Team.PrideTor
+Imports CategoryManager.PrideTor
 Partial Friend Class ThisApp
    Friend Class Exceptions
       ''' <summary>

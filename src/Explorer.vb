@@ -1,7 +1,5 @@
-Imports PrideTor = Team.PrideTor
 Imports Office = Microsoft.Office.Core
 Imports OutlookEx = Microsoft.Office.Interop.Outlook
-Imports PrideTorOutlook = Team.PrideTor.Outlook
 
 Partial Friend Class ThisApp
    Partial Friend Class Explorer
@@ -14,5 +12,11 @@ Partial Friend Class ThisApp
       Private _ItemRemoved As Boolean
 
    End Class
+
+   ''' <summary>
+   ''' The windows (explorer and inspector) that carry a category task pane.
+   ''' </summary>
+   Friend Interface IQCWindow
+   End Interface
 
 End Class

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 
 Imports VB = Microsoft.VisualBasic
-Imports PrideTor
+Imports CategoryManager.PrideTor
 Imports Redemption
 Imports System.Drawing
 

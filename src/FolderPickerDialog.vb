@@ -1,6 +1,6 @@
-Imports PrideTor.ControlsTT
+Imports CategoryManager.PrideTor.ControlsTT
 Imports C1.Win.C1FlexGrid.Classic
-Imports FolderPicker
+Imports CategoryManager.FolderPicker
 
 Friend Class FolderPickerDialog
     Implements PrideTor.IControlResource, PrideTor.IFormSize
@@ -239,7 +239,7 @@ Friend Class FolderPickerDialog
                 ' Default items are pre-checked and counted only in multi-selection mode. Deeper
                 ' default folders get checked when their parents are expanded and this method runs
                 ' for their children.
-                If Not (DoCheckDefault AndAlso _DefaultSelection(item.EntryID)) Then
+                If Not (DoCheckDefault AndAlso _DefaultSelection.Contains(item.EntryID)) Then
                     CheckStatus = CellCheckedSettings.Unchecked
                 Else
                     CheckStatus = CellCheckedSettings.Checked
@@ -600,13 +600,13 @@ Friend Class FolderPickerDialog
         _IsLoaded = True
     End Sub
 
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular, PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get
     End Property
 
-    Friend ReadOnly Property FlexGrids() As System.Windows.Forms.Control()
+    Friend ReadOnly Property FlexGrids() As System.Windows.Forms.Control() Implements PrideTor.IFormSize.FlexGrids
         Get
             Return Nothing
         End Get

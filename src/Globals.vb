@@ -1,4 +1,3 @@
-Imports Team.PrideTor
 Partial Friend Class ThisApp
    Friend Class Globals
 

@@ -139,7 +139,7 @@ Friend Class Masterlist
         Select Case VbofFile.Extension()
             Case ".txt", ".csv"
                 Dim Content As String = MasterlistConverter.ToCsv(List)
-                VbofFile.Write(Content)
+                VbofFile.Write(Content, False)
             Case Else
                 Throw New ThisApp.Exceptions.FileFormatNotSupportedException()
         End Select
@@ -1434,7 +1434,7 @@ Friend Class Masterlist
                     VbofFile = New PrideTor.File(TargetFilePath)
                 Loop
 
-                VbofFile.Write(Data)
+                VbofFile.Write(Data, False)
                 CType(Message, Redemption.IRDOMail).SaveAs(BackupFilename & ".msg", Redemption.rdoSaveAsType.olMSGUnicode)
 
                 Return TargetFilePath

@@ -93,9 +93,9 @@ Friend Class MasterlistPermissions
 
     ''' <summary>
     ''' Builds permissions from the user's sync configuration. With feature Ent5 licensed, public
-    ''' categories depend on sync direction. FromServer allows only colour changes, and only when
-    ''' server colours do not replace the user's. ToServer and TwoWay keep every public flag
-    ''' allowed, and only ToServer lets public groups be edited. Private categories follow
+    ''' categories depend on sync direction. Import allows only colour changes, and only when
+    ''' server colours do not replace the user's. Export and Both keep every public flag
+    ''' allowed, and only Export lets public groups be edited. Private categories follow
     ''' AllowPrivateCategories for all four actions.
     ''' </summary>
     Friend Sub New()
@@ -109,7 +109,7 @@ Friend Class MasterlistPermissions
                 Dim allowPrivCats As Boolean = config.AllowPrivateCategories
                 ' Any other direction leaves CanEditPublicGroups False.
                 Select Case config.SyncDirection
-                    Case SyncWorker.SyncDirection.FromServer
+                    Case SyncWorker.SyncDirection.Import
                         With Me.PublicCats
                             .AddAllowed = False
                             .DelAllowed = False
@@ -117,9 +117,9 @@ Friend Class MasterlistPermissions
                             .EditNameAllowed = False
                         End With
                         Me._CanEditPublicGroups = False
-                    Case SyncWorker.SyncDirection.ToServer
+                    Case SyncWorker.SyncDirection.Export
                         Me._CanEditPublicGroups = True
-                    Case SyncWorker.SyncDirection.TwoWay
+                    Case SyncWorker.SyncDirection.Both
                         Me._CanEditPublicGroups = False
                 End Select
                 With Me.PrivateCats

@@ -282,7 +282,7 @@ Partial Friend Class PrideTor
         Friend Shared Function Start(ByVal FullName As String) As Boolean
             Try
                 If File.Exists(FullName) Then
-                    Dim p As Process = System.Diagnostics.Process.Start(FullName)
+                    Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(FullName)
                 End If
             Catch ex As Exception
                 PrideTor.Log.WriteMsg(ex)

@@ -734,7 +734,6 @@ Partial Friend Class PrideTor
         Private Const PROG_ID As String = "dimdo."
 
         Friend Const USERPROP_GUID As String = "{00020329-0000-0000-C000-000000000046}"
-        Friend Const PropDoesNotExist As Int32 = &H8004010F
 
         Private Shared _LogoffSession As Boolean = False
         Private Shared _Session As Redemption.RDOSession = Nothing

@@ -17,7 +17,6 @@ Partial Friend Class PrideTor
 
 #Region "Properties"
 
-        Private Const PR_STORE_OFFLINE As Integer = 1714552843  '&H6632000B
 
 #End Region
 
@@ -25,7 +24,7 @@ Partial Friend Class PrideTor
 #End Region
 
 ''' <summary>Erstellt eine Support-Anfrage</summary>
-        Friend Function CreateQuoteRequest(ByVal LicenseInfo As String, ByVal CustomerInfo As String, ByVal LastLicensedVersion As String, ByVal RunningVersion As String, ByVal LicenseId As String, ByVal LicenseDate As DateTime?) As SupportMail
+        Friend Function CreateQuoteRequest(ByVal LicenseInfo As String, ByVal CustomerInfo As String, ByVal LastLicensedVersion As String, ByVal RunningVersion As String, ByVal LicenseId As String, ByVal LicenseDate As System.DateTime?) As SupportMail
             Dim Body = ""
             Try
 
@@ -316,7 +315,7 @@ Partial Friend Class PrideTor
 
         Private Function UILangID() As String
             Try
-                UILangID = CStr(_MsOutlookApp.LanguageSettings(MsoAppLanguageID.msoLanguageIDUI))
+                UILangID = CStr(_MsOutlookApp.LanguageSettings.LanguageID(MsoAppLanguageID.msoLanguageIDUI))
             Catch
                 UILangID = ""
             End Try
@@ -490,6 +489,16 @@ Partial Friend Class PrideTor
 
     Friend Interface IControlResource
         Function GetResource(ByVal Tag As Integer) As String
+        ReadOnly Property Formular() As System.Windows.Forms.Form
+    End Interface
+
+    Friend Interface IFormSize
+        ReadOnly Property Formular() As System.Windows.Forms.Form
+        ReadOnly Property FlexGrids() As System.Windows.Forms.Control()
+    End Interface
+
+    Friend Interface ISerialize
+        Property Data() As String
     End Interface
 
     Friend Interface IObjectResource

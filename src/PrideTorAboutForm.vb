@@ -62,7 +62,7 @@ Friend Class PrideTorAboutForm
     '============================================================================
     ' IControlResource-Member
     '============================================================================
-    ReadOnly Property Formular() As System.Windows.Forms.Form
+    ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             'Weitergeben des Formulars an die übergreifende Ressource
             Return Me

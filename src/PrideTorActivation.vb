@@ -6,6 +6,11 @@ Imports System.Threading
 ''' minutes, but only when the daily check passes.
 ''' </summary>
 Friend Class PrideTorActivation
+    ''' <summary>
+    ''' Started by PrideTorOutlook at start-up.
+    ''' </summary>
+    Friend Shared ReadOnly Current As New PrideTorActivation()
+
     Private WithEvents _Timer As PrideTorTask.Timer = Nothing
     Private _Startup As Boolean
     Private _Busy As Boolean
@@ -15,6 +20,10 @@ Friend Class PrideTorActivation
     Private Const _TimerInterval As Integer = 2
     Private _ActivateTicks As Integer
     Private ReadOnly _ActivationDayCheck As PrideTor.Misc.DailyCheck = New PrideTor.Misc.DailyCheck("04031504")
+    ''' <summary>
+    ''' The licence ID of the request that is running; its answer is for this ID.
+    ''' </summary>
+    Private _RequestedId As String
 
 
     ''' <summary>
@@ -68,6 +77,10 @@ Friend Class PrideTorActivation
             ' in the catch blocks, so no activation is attempted on this tick.
             Worker.AsyncMethod.ThrowLastException()
 
+            ' The answer of a finished request is handed to the licence on the next tick.
+            Dim res As Worker.AsyncMethod.MethodResult = Worker.AsyncMethod.Result()
+            If res IsNot Nothing Then evaluateResponse(res.Data)
+
             Dim performActivation As Boolean
 
             ' During startup the tick counter is not advanced. Activation waits until the worker
@@ -96,6 +109,8 @@ Friend Class PrideTorActivation
                 Dim url As String = act.Link
 
                 If (Not unlim) Then
+                    _RequestedId = act.Request.LicenseId
+                    Worker.AsyncMethod.Invoke(New Worker.AsyncMethod.MethodData(act), True)
                 End If
             End If
 
@@ -111,6 +126,24 @@ Friend Class PrideTorActivation
         Finally
             _Busy = False
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Any answer of the server marks the day as checked, so the 10-minute repeats run. Only OK
+    ''' confirms the licence; UnknownLicense, LockedLicense and LimitExceeded refuse it.
+    ''' </summary>
+    Private Sub evaluateResponse(response As Activation1.ServerResponce)
+        _ActivationDayCheck.CheckedToday = True
+
+        Select Case response.State
+            Case ServerResponseEnum.OK
+                PrideTorLicense.License.Activated(_RequestedId, True)
+            Case ServerResponseEnum.UnknownLicense, ServerResponseEnum.LockedLicense
+                PrideTorLicense.License.Activated(_RequestedId, False)
+            Case ServerResponseEnum.LimitExceeded
+                PrideTorLicense.License.Activated(_RequestedId, False)
+                Throw New PrideTorLogon.Exceptions.LimitExceededException(_RequestedId)
+        End Select
     End Sub
 
     '------------------------------------
@@ -225,7 +258,26 @@ Friend Class PrideTorActivation
 
         End Class
 
-        Private ReadOnly _Url As String = "https://" & "www.activation.example/api/" & "data="
+        Private ReadOnly _Url As String = GetServerAddress("https://" & "www.activation.example/api/") & "data="
+
+        ''' <summary>
+        ''' The server address is the setting ActivationServer in section [Default] of the common
+        ''' settings.ini (CommonData), else DefaultAddress.
+        ''' </summary>
+        Private Shared Function GetServerAddress(DefaultAddress As String) As String
+            Try
+                Dim fn As String = PrideTor.Folder.GetFolderCommonAppData() & "settings.ini"
+                If IO.File.Exists(fn) Then
+                    Dim ini As New PrideTorTask.IniFile(3, 1000, 3000)
+                    ini.Read(fn)
+                    Dim value As String = ini("ActivationServer", "[Default]").Trim
+                    If value.Length > 0 Then Return value
+                End If
+            Catch ex As Exception
+                PrideTor.Log.WriteMsg(ex)
+            End Try
+            Return DefaultAddress
+        End Function
 
         ''' <summary>
         ''' The request is built when Activation1 is constructed, so Link reflects the machine
@@ -245,8 +297,21 @@ Friend Class PrideTorActivation
         End Property
 
         Friend Class ServerResponce
-            Public Sub New(Optional ServerResponse As String = Nothing)
+            Friend ReadOnly State As ServerResponseEnum = ServerResponseEnum.None
 
+            ''' <summary>
+            ''' The server answers with the number of a ServerResponseEnum value in the first
+            ''' line, e.g. "1" = OK, "2" = UnknownLicense. Anything else is a ServerError.
+            ''' </summary>
+            Public Sub New(Optional ServerResponse As String = Nothing)
+                If ServerResponse Is Nothing Then Return
+                Dim value As Integer
+                Dim firstLine As String = ServerResponse.Split({vbCr, vbLf}, StringSplitOptions.None)(0).Trim
+                If Integer.TryParse(firstLine, value) AndAlso [Enum].IsDefined(GetType(ServerResponseEnum), value) Then
+                    State = CType(value, ServerResponseEnum)
+                Else
+                    State = ServerResponseEnum.ServerError
+                End If
             End Sub
 
 
@@ -322,6 +387,32 @@ Friend Class PrideTorActivation
 
             Friend Shared Sub Invoke(requestResult As Boolean, Optional TimeoutValue As Integer = 180 * 1000)
                 Invoke(Nothing, requestResult, TimeoutValue)
+            End Sub
+
+            ''' <summary>
+            ''' Runs Execute in a worker thread. With requestResult the response is kept for
+            ''' Result(); a running call throws AsyncRunningException.
+            ''' </summary>
+            Friend Shared Sub Invoke(Data As MethodData, requestResult As Boolean, Optional TimeoutValue As Integer = 180 * 1000)
+                If IsRunning Then Throw New PrideTor.Exceptions.AsyncRunningException()
+
+                Dim worker As New AsyncMethod(TimeoutValue)
+                Interlocked.Exchange(_Worker, worker)
+                Try
+                    Dim callback As New AsyncCallback(AddressOf worker.AsyncMethodCallback)
+                    Dim state As New CallbackData(requestResult, Data)
+                    If requestResult Then
+                        Dim caller As New FunctionCaller(AddressOf worker.FunctionCall)
+                        caller.BeginInvoke(Data, callback, state)
+                    Else
+                        Dim caller As New MethodCaller(AddressOf worker.MethodCall)
+                        caller.BeginInvoke(Data, callback, state)
+                    End If
+                Catch
+                    Interlocked.Exchange(_Started, Nothing)
+                    Interlocked.Exchange(_Worker, Nothing)
+                    Throw
+                End Try
             End Sub
 
             Friend Shared Sub ThrowLastException()

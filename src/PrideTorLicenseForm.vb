@@ -357,7 +357,7 @@ Friend Class PrideTorLicenseForm
                     If (Not License.FeatureStatus(LicenseExt.FeaturesEnum.Ent5) = -1) Then
                         ' SyncConfig - Version aktuell gültig
                         Try
-                            Dim sc As Sync.SyncConfig = ThisApp.Settings.SyncData.ServerData.ConfigUser
+                            Dim sc As SyncConfig = ThisApp.Settings.SyncData.ServerData.ConfigUser
                             sConfig = sc.ToString
                         Catch ex As Exception
                             PrideTor.Log.WriteMsg(ex)
@@ -393,7 +393,7 @@ Friend Class PrideTorLicenseForm
         End Try
     End Sub
 
-    Private Sub img_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub img_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles img.Click
         Try
             CallWebshop()
         Catch ex As Exception
@@ -402,7 +402,7 @@ Friend Class PrideTorLicenseForm
         End Try
     End Sub
 
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

@@ -51,6 +51,7 @@ Friend Class PrideTorOutlook
                     PrideTorLicense.License.Init()
                 End If
                 PrideTorLicense.License.Verify(False, False, True)
+                PrideTorActivation.Current.SyncStart()
             Catch ex As Exception
                 PrideTor.Log.WriteMsg(ex)
             End Try

@@ -255,10 +255,10 @@ Friend Class PrideTorTask
             End Get
         End Property
 
-        ''' <summary>Returns _File.Name</summary>
+        ''' <summary>Returns _File.FullName</summary>
         Friend ReadOnly Property FullName As String
             Get
-                Return _File.Name
+                Return _File.Directory.FullName & _File.Name
             End Get
         End Property
 
@@ -460,11 +460,11 @@ Friend Class PrideTorTask
         Default Friend Property Item(ByVal key As String, Optional section As String = "[Default]") As String
             Get
                 If _File Is Nothing Then Throw New NullReferenceException
-                Return _File(key, section)
+                Return _File.Item(key, section)
             End Get
             Set(value As String)
                 If _File Is Nothing Then Throw New NullReferenceException
-                _File(key, section) = value
+                _File.Item(key, section) = value
             End Set
         End Property
         ''' <summary>If exists the file True/False</summary>

@@ -1,10 +1,6 @@
-Imports PrideTor.VbOut
 Imports C1.Win.C1FlexGrid
 Imports CategoryManager.QcGlobal
-Imports CategoryManager.QcDataWriter
-Imports PrideTorLicense.License
-Imports CategoryManager.QcToolstripResources
-Imports CategoryManager.QcFilter
+Imports CategoryManager.PrideTorLicense.License
 Imports System.Resources
 
 

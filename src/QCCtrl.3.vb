@@ -1,18 +1,12 @@
-Imports PrideTor
-Imports PrideTor.Outlook
-Imports PrideTor.Outlook.Toolbar
-Imports PrideTor.PrideTorFlexGrid
-Imports PrideTor.ControlsTT
+Imports CategoryManager.PrideTor
+Imports CategoryManager.PrideTorFlexGrid
+Imports CategoryManager.PrideTor.ControlsTT
 Imports C1.Win.C1FlexGrid
 Imports C1.Win.C1FlexGrid.Classic
-Imports ThisApp
-Imports GuiBase
-Imports CatSend.ManagerCommands
-Imports CatSend.Events
-Imports ALVALIA
+Imports CategoryManager.ThisApp
 Imports CategoryManager.QcGlobal
-Imports SyncHelper
-Imports SyncWorker
+Imports CategoryManager.SyncHelper
+Imports CategoryManager.SyncWorker
 Imports System.Collections.ObjectModel
 
 Partial Public Class QCCtrl
@@ -64,7 +58,7 @@ Partial Public Class QCCtrl
         With ThisApp.Settings
             _LicenseInfo = .GetLicenseInfoForQc
             ' The last selected group is stored per message class of the owning window.
-            _LastGroupSelected = .Item(owner.MsgClass)
+            _LastGroupSelected = .DefaultGroup(owner.MsgClass)
         End With
 
         With New MasterlistPermissions
@@ -206,26 +200,31 @@ Partial Public Class QCCtrl
 
         ' Without an argument the control's current view filter is shown.
         If Filter Is Nothing Then Filter = ViewFilter
+        ' Without an explorer there is no view filter; EnableControls switches the filter menu off.
+        If Filter Is Nothing Then
+            EnableControls()
+            Return
+        End If
         Dim tb As ToolStripMenuItem = Nothing
 
         Select Case Filter.Join
-            Case ViewFilter.JoinSetting.And
+            Case ViewFilter.JoinSetting.JoinAND
                 tb = tbFilterJoinAnd
-            Case ViewFilter.JoinSetting.Or
+            Case ViewFilter.JoinSetting.JoinOR
                 tb = tbFilterJoinOr
         End Select
         CheckFilterJoinMenu(tb)
 
         Select Case Filter.Restriction
-            Case ViewFilter.RestrictSetting.IsEqual
+            Case ViewFilter.RestrictSetting.Equal
                 tb = tbFilterCondEqual
-            Case ViewFilter.RestrictSetting.IsUnequal
+            Case ViewFilter.RestrictSetting.Unequal
                 tb = tbFilterCondUnequal
             Case ViewFilter.RestrictSetting.ContainsNot
                 tb = tbFilterCondContainsNot
-            Case ViewFilter.RestrictSetting.IsEmpty
+            Case ViewFilter.RestrictSetting.Empty
                 tb = tbFilterCondIsEmpty
-            Case ViewFilter.RestrictSetting.IsNotEmpty
+            Case ViewFilter.RestrictSetting.NotEmpty
                 tb = tbFilterCondIsNotEmpty
             ' An unknown restriction leaves no condition item checked.
             Case Else
@@ -444,7 +443,7 @@ Partial Public Class QCCtrl
 
             With ThisApp.Settings.SyncData.ServerData.ConfigUser
                 Select Case .SyncDirection
-                    Case SyncDirection.Download
+                    Case SyncDirection.Import
                         MoveCat = True
                     Case Else
                         MoveCat = False
@@ -585,7 +584,7 @@ Partial Public Class QCCtrl
                 GetCurrentCategories(MyParent, _SelectedCategories, _SelectedItems)
             End If
         Catch ex As Exception
-            Log.WriteMsg(ex)
+            PrideTor.Log.WriteMsg(ex)
         End Try
     End Sub
 
@@ -614,7 +613,7 @@ Partial Public Class QCCtrl
                 AddToHitlist(newCat)
             End If
         Catch ex As Exception
-            Log.WriteMsg(ex)
+            PrideTor.Log.WriteMsg(ex)
             MsgBox(ex.Message, MsgBoxStyle.Information)
         Finally
             ' Runs even after a failed save, so the panel reloads the categories that are actually
@@ -650,7 +649,7 @@ Partial Public Class QCCtrl
                 End If
             Next
         Catch ex As Exception
-            Log.WriteMsg(ex)
+            PrideTor.Log.WriteMsg(ex)
         End Try
     End Sub
 
@@ -700,7 +699,7 @@ Partial Public Class QCCtrl
             fg.Row = k
             fg.Col = _ColCheck
         Catch ex As Exception
-            Log.WriteMsg(ex)
+            PrideTor.Log.WriteMsg(ex)
         End Try
     End Sub
 
@@ -718,11 +717,11 @@ Partial Public Class QCCtrl
             If dl IsNot Nothing Then
                 ' The stored list is read from its last entry to its first.
                 For i = dl.Count To 1 Step -1
-                    lst.Add(dl(i))
+                    lst.Add(dl.Item(i))
                 Next
             End If
         Catch ex As Exception
-            Log.WriteMsg(ex)
+            PrideTor.Log.WriteMsg(ex)
         End Try
     End Sub
 
@@ -747,7 +746,7 @@ Partial Public Class QCCtrl
             dl.Remove(Search)
             dl.InsertFirst(Search)
         Catch ex As Exception
-            Log.WriteMsg(ex)
+            PrideTor.Log.WriteMsg(ex)
         End Try
     End Sub
 

@@ -28,7 +28,7 @@ Partial Public Class QCCtrl
                     If Not _ActiveSearch Then
                         'first search -> save selection
                         StoreSelectedRows(True)
-                        _RowSelectionBeforeSearch = _RowSelection
+                        _RowSelectionBeforeSearch = _RowSelection.Copy()
                         _RestoreBeforeSearch = True
                     End If
 
@@ -811,17 +811,17 @@ Partial Public Class QCCtrl
 
         If Not VF Is Nothing Then
             Select Case VF.Restriction
-                Case Global.CategoryManager.ViewFilter.RestrictSetting.xMATCH
+                Case Global.CategoryManager.ViewFilter.RestrictSetting.Empty
                     Result = Me.GetResource(3383)
-                Case Global.CategoryManager.ViewFilter.RestrictSetting.xNOMATCH
+                Case Global.CategoryManager.ViewFilter.RestrictSetting.NotEmpty
                     Result = Me.GetResource(3384)
                 Case Else
                     ' MATCH and NOMATCH get only their text. The other restrictions have the
                     ' selected names appended. Example: names A, B, C with JoinAND give prefix &
                     ' "'A'" & joint & "'B'" & joint & "'C'". With a single name no joint is used.
                     Select Case VF.Restriction
-                        Case Global.CategoryManager.ViewFilter.RestrictSetting.xOR : Result = Me.GetResource(3380)
-                        Case Global.CategoryManager.ViewFilter.RestrictSetting.xAND : Result = Me.GetResource(3381)
+                        Case Global.CategoryManager.ViewFilter.RestrictSetting.Equal : Result = Me.GetResource(3380)
+                        Case Global.CategoryManager.ViewFilter.RestrictSetting.Unequal : Result = Me.GetResource(3381)
                         Case Else : Result = Me.GetResource(3382)
                     End Select
 

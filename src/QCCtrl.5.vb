@@ -37,12 +37,14 @@ Partial Public Class QCCtrl
     ''' </summary>
     Private ReadOnly Property ViewFilter() As ViewFilter
         Get
-            Dim ex As ThisApp.Explorer
+            Dim ex As ThisApp.Explorer = Nothing
             If Not _Parent.IsInspector Then
                 ex = DirectCast(_Parent, ThisApp.Explorer)
-            Else
+            ElseIf PrideTorOutlook.ActiveWindow.VbExplorer IsNot Nothing Then
                 ex = PrideTorOutlook.ActiveWindow.VbExplorer.AppExplorer
             End If
+            ' An inspector opened without any explorer has no folder view to filter.
+            If ex Is Nothing Then Return Nothing
             Return ex.ViewFilter
         End Get
     End Property

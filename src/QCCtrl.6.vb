@@ -158,7 +158,7 @@ Partial Public Class QCCtrl
 #End Region
 
 #Region " Eigenschaften "
-    Friend ReadOnly Property Formular() As System.Windows.Forms.Form
+    Friend ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             Return Nothing
         End Get
@@ -210,17 +210,20 @@ Partial Public Class QCCtrl
         tdEdit.Enabled = True
         tdMasterlist.Enabled = True
         tdGroup.Enabled = True
-        tdFilter.Enabled = True
+        ' Without an explorer (ViewFilter Nothing) there is no folder view to filter.
+        tdFilter.Enabled = (ViewFilter IsNot Nothing)
 
         tbFilterCondition.Enabled = True
         ' The AND/OR join is unavailable for the two "unknown" restrictions, and every other
         ' restriction allows it.
-        Select Case ViewFilter.Restriction
-            Case ViewFilter.RestrictSetting.UnknownContainingAny, ViewFilter.RestrictSetting.UnknownContainingNone
-                tbFilterJoin.Enabled = False
-            Case Else
-                tbFilterJoin.Enabled = True
-        End Select
+        If ViewFilter IsNot Nothing Then
+            Select Case ViewFilter.Restriction
+                Case ViewFilter.RestrictSetting.Empty, ViewFilter.RestrictSetting.NotEmpty
+                    tbFilterJoin.Enabled = False
+                Case Else
+                    tbFilterJoin.Enabled = True
+            End Select
+        End If
         tbFilterApply.Enabled = True
 
         cboGroups.Enabled = True
@@ -358,7 +361,7 @@ Partial Public Class QCCtrl
                     strText = "Es werden alle Kategorien aus allen ausgewählten Outlookelementen gelöscht."
                     strText &= vbCrLf & vbCrLf & "Möchten Sie fortfahren?"
                 Case 12003 : strText = "Search List (ESC)"
-                Case 12007 : strText = "The list cannot be dispayed."
+                Case 12007 : strText = "The list cannot be displayed."
                 Case 12008 : strText = "The trial has expired."
                 Case 12116 : strText = " Assign free keywords"
                 Case 12117 : strText = "Assign free keywords (type anything, and press Enter to assign the text)"
@@ -401,7 +404,7 @@ Partial Public Class QCCtrl
                 Case 13363 : strText = "Resets the filter on the Outlook folder."
                 Case 13380 : strText = "Category equals "
                 Case 13381 : strText = "Category unequals "
-                Case 13382 : strText = "Category contains "
+                Case 13382 : strText = "Category does not contain "
                 Case 13383 : strText = "Category is empty"
                 Case 13384 : strText = "Category is not empty"
                 Case 13390 : strText = " and "

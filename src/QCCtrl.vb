@@ -1,7 +1,4 @@
-Imports PrideTor
-Imports PrideTor.Constants
-Imports PrideTor.LOG
-Imports PrideTor.Tools
+Imports CategoryManager.PrideTor
 
 Imports C1.Win.C1FlexGrid.Classic
 
@@ -66,7 +63,7 @@ Partial Public Class QCCtrl
 
 #Region "FlexGrid Columns"
     Friend WithEvents fg As C1FlexGridClassic
-    Private WithEvents fg1 As C1.Win.C1FlexGrid.C1FlexGrid = fg
+    Private WithEvents fg1 As C1.Win.C1FlexGrid.C1FlexGrid
 #End Region
 #Region "Members"
 
@@ -165,6 +162,8 @@ Partial Public Class QCCtrl
     ''' </summary>
     Public Sub New()
         InitializeComponent()
+        ' fg1 is the same grid as fg, so its CellChecked handler is wired from the start.
+        fg1 = fg
     End Sub
 
 End Class

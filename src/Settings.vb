@@ -1,9 +1,9 @@
 Imports Microsoft.Office.Core
-Imports PrideTor
+Imports CategoryManager.PrideTor
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports System.Windows.Forms
-Imports PrideTorTask
-Imports SyncHelper
+Imports CategoryManager.PrideTorTask
+Imports CategoryManager.SyncHelper
 
 
 ''' <summary>
@@ -750,7 +750,7 @@ Friend Class Settings
             Dim Smtp As String = ""
             Dim Multipart As Boolean = False
             Dim Names As Collection = Nothing
-            PrideTor.Dimdo.GetCurrentUserDefaultSmtpAdr(Mailadr, SmtpCode, Smtp, Multipart, Names)
+            PrideTor.Dimdo.GetCurrentUserDefaultSmtpAdr(SmtpCode, Mailadr, Smtp, Multipart, Names)
             If Smtp.Length > 0 Then
                 Return Smtp
             ElseIf Mailadr.Length > 0 Then
@@ -1217,8 +1217,10 @@ Friend Class Settings
         ini("AutoCatFolder1StoreID", key) = _AutoCatFolder1StoreID
         ini("AutoCatFolder2EntryID", key) = _AutoCatFolder2EntryID
         ini("AutoCatFolder2StoreID", key) = _AutoCatFolder2StoreID
+        ini("AutoCatInbox2Path", key) = _AutoCatInbox2Path
 
         ini("AutoCatItemsReceivedWithin", key) = Me.AutoCatItemsReceivedWithin
+        ini("DelayAutoCategorize", key) = Me.DelayAutoCategorize
         ini("ExecuteDisabledRules", key) = PrideTor.Misc.Abs(Me.ExecuteDisabledRules)
 
         key = "[CategoryFilter]"
@@ -1267,7 +1269,7 @@ Friend Class Settings
         folder = PrideTor.Folder.GetFolderUserAppData()
         fn = folder & AUTOCAT_BLACKLIST
         Dim fc As New PrideTor.File(fn)
-        fc.Write(_AutoCatBlacklist.Data())
+        fc.Write(_AutoCatBlacklist.Data(), False)
         ' Clearing Changed marks the list as matching the file just written.
         _AutoCatBlacklist.Changed = False
     End Sub
@@ -1277,7 +1279,7 @@ Friend Class Settings
         folder = PrideTor.Folder.GetFolderUserAppData()
         fn = folder & AUTOCAT_RULES
         Dim fc As New PrideTor.File(fn)
-        fc.Write(_AutoCatRules.Data())
+        fc.Write(_AutoCatRules.Data(), False)
         _AutoCatRules.Changed = False
     End Sub
 
@@ -1292,7 +1294,7 @@ Friend Class Settings
         folder = PrideTor.Folder.GetFolderUserAppData()
         fn = folder & CATEGORY_SEARCH_FILE
         Dim fc As New PrideTor.File(fn)
-        fc.Write(_CategorySearchList.Data())
+        fc.Write(_CategorySearchList.Data(), False)
         _CategorySearchList.Changed = False
     End Sub
 

@@ -43,7 +43,7 @@ Friend Class Stores
 
 #Region " Events "
 
-    Private Sub _Stores_StoreAdd(ByVal Store As Redemption.IRDOStore)
+    Private Sub _Stores_StoreAdd(ByVal Store As Redemption.IRDOStore) Handles _Stores.StoreAdd
         Try
             ' Saved first so StoreChanged is raised only when the flag actually flips.
             Dim CurrentState As Boolean = Me._IsImapStoreLoaded
@@ -62,7 +62,7 @@ Friend Class Stores
         End Try
     End Sub
 
-    Private Sub _Stores_StoreChange(ByVal Store As Redemption.IRDOStore)
+    Private Sub _Stores_StoreChange(ByVal Store As Redemption.IRDOStore) Handles _Stores.StoreChange
         Try
             Dim CurrentState As Boolean = Me._IsImapStoreLoaded
             Me.SearchImapStore()
@@ -85,7 +85,7 @@ Friend Class Stores
     ''' Only the removed store's key is passed, so a full rescan decides whether any other IMAP
     ''' store remains.
     ''' </summary>
-    Private Sub _Stores_StoreRemove(ByVal InstanceKey As String)
+    Private Sub _Stores_StoreRemove(ByVal InstanceKey As String) Handles _Stores.StoreRemove
         Try
             Dim CurrentState As Boolean = Me._IsImapStoreLoaded
             Me.SearchImapStore()

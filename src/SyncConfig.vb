@@ -198,9 +198,10 @@ Friend Class SyncConfig
             sCat = "[Sync]"
             varDirection = PrideTor.Convert.StringToInteger(oINI("SyncDirection", sCat))
             testDirection = varDirection
-            ' Only Import, Both or None are accepted from the file. Any other number, including
-            ' Export, is stored as None.
+            ' Only Import, Export, Both or None are accepted from the file. Any other number is
+            ' stored as None.
             If testDirection <> SyncWorker.SyncDirection.Import AndAlso _
+                    testDirection <> SyncWorker.SyncDirection.Export AndAlso _
                     testDirection <> SyncWorker.SyncDirection.Both AndAlso _
                     testDirection <> SyncWorker.SyncDirection.None Then
                 Sc.SyncDirection = SyncWorker.SyncDirection.None

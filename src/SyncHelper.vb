@@ -933,11 +933,12 @@ Friend Class SyncHelper
       If LockEdit Then
         LockEdit = Me._Categories.UnlockEdit()
       End If
-      ' doQuit stops sync with an event so listeners see Off. Otherwise a Running state is set
-      ' back to Waiting, so the next tick starts from a settled state.
+      ' doQuit stops sync with an event so listeners see Off. Otherwise a Running state ends as
+      ' Complete and is set back to Waiting, so the next tick starts from a settled state.
       If doQuit Then
         Me.SyncStop(True)
       ElseIf Me.CurrentSyncState = SyncWorker.SyncState.Running Then
+        Me.CurrentSyncState = SyncWorker.SyncState.Complete
         Me.CurrentSyncState = SyncWorker.SyncState.Waiting
       End If
       Me._Busy = False
@@ -1207,7 +1208,13 @@ Friend Class SyncHelper
               importfiles.Add(New SyncWorker.WorkerFile(testfiles(i)))
 
             Case Else
-              importfiles.Add(New SyncWorker.WorkerFile(testfiles(i)), , , filenumber - 1)
+              ' Numbers need not follow each other, so the file goes before the first one with a
+              ' higher number.
+              j = 1
+              Do While j < importfiles.Count AndAlso getNumericValue(importfiles(j).File.Name) < filenumber
+                j += 1
+              Loop
+              importfiles.Add(New SyncWorker.WorkerFile(testfiles(i)), , j)
 
           End Select
         End If
@@ -1950,13 +1957,14 @@ Friend Class SyncHelper
 
   ''' <summary>
   ''' Returns the text between the last "[" and the last "]", converted to Integer; "Categories
-  ''' [12].xml" gives 12.
+  ''' [12].xml" gives 12; a name without a number in brackets gives 0.
   ''' </summary>
   Private Function getNumericValue(ByVal Fullname As String) As Integer
     Dim pos2 As Integer
     Dim pos1 As Integer
     pos2 = Fullname.LastIndexOf("]")
-    pos1 = Fullname.LastIndexOf("[", pos2)
+    pos1 = If(pos2 < 0, -1, Fullname.LastIndexOf("[", pos2))
+    If pos1 < 0 Then Return 0
     Return Fullname.Substring(pos1 + 1, pos2 - pos1 - 1)
   End Function
 
@@ -2772,6 +2780,31 @@ Friend Class SyncHelper
 #Region " Invoke "
         Friend Shared Sub Invoke(ByVal requestResult As Boolean, Optional ByVal TimeoutValue As Integer = 180000)
           AsyncMethod.Invoke(Nothing, requestResult, TimeoutValue)
+        End Sub
+
+        ''' <summary>
+        ''' Starts the read on a pool thread; AsyncMethodCallback takes the result. Refused while a
+        ''' read runs: with AsyncRunningException, or with TimeoutException once it has run longer
+        ''' than its timeout.
+        ''' </summary>
+        Friend Shared Sub Invoke(ByVal Data As MethodData, ByVal requestResult As Boolean, ByVal TimeoutValue As Integer)
+          If IsRunning Then
+            If Timeout Then
+              Throw New PrideTor.Exceptions.TimeoutException(CStr(_TimeoutValue \ 1000) & "s")
+            End If
+            Throw New PrideTor.Exceptions.AsyncRunningException(Nothing)
+          End If
+
+          Dim worker As New AsyncMethod(TimeoutValue)
+          Interlocked.Exchange(_Worker, worker)
+          Dim callback As New CallbackData(requestResult, Data)
+          If requestResult Then
+            Dim caller As New FunctionCaller(AddressOf worker.FunctionCall)
+            caller.BeginInvoke(Data, AddressOf worker.AsyncMethodCallback, callback)
+          Else
+            Dim caller As New MethodCaller(AddressOf worker.MethodCall)
+            caller.BeginInvoke(Data, AddressOf worker.AsyncMethodCallback, callback)
+          End If
         End Sub
 
 #End Region

@@ -62,4 +62,32 @@ Friend Class SyncInfo
         Me.User = ""
         Me.Exists = False
     End Sub
+
+    ''' <summary>
+    ''' Reads SyncInfo.ini, section [SyncInfo]. A missing file clears the values and leaves Exists
+    ''' False.
+    ''' </summary>
+    Friend Sub Read(ByVal FileName As String)
+        Me.Clear()
+        If PrideTor.File.Exists(FileName) Then
+            Dim ini As New PrideTorTask.IniFile(3, 1000, 3000)
+            ini.Read(FileName)
+            Me.GUID = ini("GUID", SECTION)
+            Me.DateTime = ini("DateTime", SECTION)
+            Me.User = ini("User", SECTION)
+            Me.Exists = True
+        End If
+    End Sub
+
+    Friend Sub Write(ByVal FileName As String)
+        Dim ini As New PrideTorTask.IniFile(3, 1000, 3000)
+        ini.Read(FileName)
+        ini("GUID", SECTION) = Me.GUID
+        ini("DateTime", SECTION) = Me.DateTime
+        ini("User", SECTION) = Me.User
+        ini.Write()
+        Me.Exists = True
+    End Sub
+
+    Private Const SECTION As String = "[SyncInfo]"
 End Class

@@ -1,8 +1,6 @@
-Imports PrideTor = Team.PrideTor
 Imports Office = Microsoft.Office.Core
 Imports C1.Win.C1FlexGrid
 Imports OutlookEx = Microsoft.Office.Interop.Outlook
-Imports PrideTorOutlook = Team.PrideTor.Outlook
 
 Partial Friend Class ThisApp
    Partial Friend Class Menu
@@ -146,8 +144,9 @@ Partial Friend Class ThisApp
                DeleteButtonClicked(Control.Context)
                Cancel = False
 
-            ' These two ids are matched but nothing happens, and Cancel keeps the value passed in.
+            ' These two ids only let the built-in command run.
             Case "MessagePrevious", "MessageNext"
+               Cancel = False
 
             Case "ViewFirstItemInFolder", "ViewLastItemInFolder"
                ' The flag is set before the built-in navigation runs, so the selection change it

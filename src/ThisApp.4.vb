@@ -6,9 +6,7 @@ Imports System.Runtime.InteropServices.Marshal
 Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 Imports System.Xml.Serialization
-Imports PrideTor
-Imports PrideTorOutlook = CategoryManager.PrideTor.Outlook
-Imports System.ServiceProcess
+Imports CategoryManager.PrideTor
 
 Partial Class ThisApp
 
@@ -40,7 +38,7 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
@@ -58,7 +56,7 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
@@ -70,7 +68,7 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
@@ -78,7 +76,7 @@ Partial Class ThisApp
                 ' Unlike Reply and Forward, this leaves _DontCallCategorizerAgain unchanged.
                 BeforeClose(Cancel)
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
@@ -89,7 +87,7 @@ Partial Class ThisApp
                     BeforeClose(Cancel)
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -124,7 +122,7 @@ Partial Class ThisApp
                         _MsItem = Nothing
                         _CatReminder = Nothing
                     Catch ex As Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
                 End If
                 ' The flag is set even when disposing is False, so a later direct Dispose call
@@ -149,7 +147,7 @@ Partial Class ThisApp
                 _MsItem = obj
                 _Key = key
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -157,7 +155,7 @@ Partial Class ThisApp
         ''' Exposes the wrapped item as Object for IOutlookItem; callers cast it to the item type
         ''' they expect.
         ''' </summary>
-        Public ReadOnly Property MsItem() As Object Implements IOutlookItem.MsItem
+        Public ReadOnly Property MsItem() As Object Implements PrideTor.IOutlookItem.MsItem
             Get
                 Return _MsItem
             End Get
@@ -223,7 +221,7 @@ Partial Class ThisApp
                         BeforeClose(Cancel)
                     End If
                 Catch ex As Exception
-                    Log.WriteMsg(ex)
+                    PrideTor.Log.WriteMsg(ex)
                     ' A failing reminder must never keep the item from closing, so Cancel is reset
                     ' after logging.
                     Cancel = False
@@ -239,7 +237,7 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
@@ -253,7 +251,7 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
@@ -264,14 +262,14 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
             Try
                 BeforeClose(Cancel)
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
@@ -279,7 +277,7 @@ Partial Class ThisApp
                 ' Unlike MailItem, the reminder runs on every Send of an appointment.
                 BeforeClose(Cancel)
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -321,7 +319,7 @@ Partial Class ThisApp
                         _MsItem = Nothing
                         _CatReminder = Nothing
                     Catch ex As Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
                 End If
                 Me.disposed = True
@@ -338,11 +336,11 @@ Partial Class ThisApp
                 _MsItem = obj
                 _Key = key
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
-        Public ReadOnly Property MsItem() As Object Implements IOutlookItem.MsItem
+        Public ReadOnly Property MsItem() As Object Implements PrideTor.IOutlookItem.MsItem
             Get
                 Return _MsItem
             End Get
@@ -402,7 +400,7 @@ Partial Class ThisApp
                         BeforeClose(Cancel)
                     End If
                 Catch ex As Exception
-                    Log.WriteMsg(ex)
+                    PrideTor.Log.WriteMsg(ex)
                     ' A failing reminder must never keep the item from closing.
                     Cancel = False
                 End Try
@@ -416,7 +414,7 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
@@ -430,7 +428,7 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
@@ -441,21 +439,21 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
             Try
                 BeforeClose(Cancel)
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
             Try
                 BeforeClose(Cancel)
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -494,7 +492,7 @@ Partial Class ThisApp
                         _MsItem = Nothing
                         _CatReminder = Nothing
                     Catch ex As Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
                 End If
                 Me.disposed = True
@@ -511,11 +509,11 @@ Partial Class ThisApp
                 _MsItem = obj
                 _Key = key
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
-        Public ReadOnly Property MsItem() As Object Implements IOutlookItem.MsItem
+        Public ReadOnly Property MsItem() As Object Implements PrideTor.IOutlookItem.MsItem
             Get
                 Return _MsItem
             End Get
@@ -575,7 +573,7 @@ Partial Class ThisApp
                         BeforeClose(Cancel)
                     End If
                 Catch ex As Exception
-                    Log.WriteMsg(ex)
+                    PrideTor.Log.WriteMsg(ex)
                     ' A failing reminder must never keep the item from closing.
                     Cancel = False
                 End Try
@@ -590,7 +588,7 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
@@ -604,7 +602,7 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
@@ -615,21 +613,21 @@ Partial Class ThisApp
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
             Try
                 BeforeClose(Cancel)
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
             Try
                 BeforeClose(Cancel)
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -668,7 +666,7 @@ Partial Class ThisApp
                         _MsItem = Nothing
                         _CatReminder = Nothing
                     Catch ex As Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
                 End If
                 Me.disposed = True
@@ -685,11 +683,11 @@ Partial Class ThisApp
                 _MsItem = obj
                 _Key = key
             Catch ex As Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
-        Public ReadOnly Property MsItem() As Object Implements IOutlookItem.MsItem
+        Public ReadOnly Property MsItem() As Object Implements PrideTor.IOutlookItem.MsItem
             Get
                 Return _MsItem
             End Get
@@ -744,7 +742,7 @@ Partial Class ThisApp
                         BeforeClose(Cancel)
                     End If
                 Catch ex As Exception
-                    Log.WriteMsg(ex)
+                    PrideTor.Log.WriteMsg(ex)
                     ' A failing reminder must never keep the item from closing.
                     Cancel = False
                 End Try
@@ -772,7 +770,7 @@ Partial Class ThisApp
                         _MsItem = Nothing
                         _CatReminder = Nothing
                     Catch ex As Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
                 End If
                 Me.disposed = True

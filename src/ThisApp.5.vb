@@ -1,6 +1,5 @@
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
-Imports PrideTor
 
 Partial Class ThisApp
 
@@ -25,21 +24,21 @@ Partial Class ThisApp
         ''' Marks the reminder as done only if the forward went ahead. A later close of the saved
         ''' item then does not ask again.
         ''' </summary>
-        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean) Handles _MsItem.Forward
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         ''' <summary>
         ''' Refreshes the task pane on a Categories change, and only while the pane is visible. If
         ''' no inspector is found under _Key, the exception is only logged.
         ''' </summary>
-        Private Sub _MsItem_PropertyChange(ByVal Name As String)
+        Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
             Try
                 If Name = "Categories" Then
                     Dim AppIns = Me.GetAppInspector
@@ -52,40 +51,40 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         ''' <summary>
         ''' As with Forward, a reply that is not cancelled stops the close handler from prompting a
         ''' second time.
         ''' </summary>
-        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         ''' <summary>
         ''' ReplyAll prompts but does not set _DontCallCategorizerAgain, so a later close of the
         ''' saved item can prompt again.
         ''' </summary>
-        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
             Try
                 BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
         End Sub
-        Private Sub _MsItem_Send(ByRef Cancel As Boolean)
+        Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
             Try
                 BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -115,7 +114,7 @@ Partial Class ThisApp
                 _Key = key
 
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
 
@@ -158,7 +157,7 @@ Partial Class ThisApp
                         _CatReminder = Nothing
 
                     Catch ex As System.Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
 
                 End If
@@ -196,7 +195,7 @@ Partial Class ThisApp
         ''' gets the reminder. A saved item with a non-empty EntryID gets it only if no Reply or
         ''' Forward has already shown it. A saved item without an EntryID closes with no prompt.
         ''' </summary>
-        Private Sub _MsItem_Close(ByRef Cancel As Boolean)
+        Private Sub _MsItem_Close(ByRef Cancel As Boolean) Handles _MsItem.Close
             'When sending an item while another is open the send event is raised and then
             'the close event of the other item is risen, which saves that old item!!
             Dim Saved As Boolean
@@ -227,7 +226,7 @@ Partial Class ThisApp
 
                     End If
                 Catch ex As System.Exception
-                    Log.WriteMsg(ex)
+                    PrideTor.Log.WriteMsg(ex)
                     ' Any failure while prompting lets the close go ahead, so the inspector is not
                     ' held open by an error.
                     Cancel = False
@@ -239,21 +238,21 @@ Partial Class ThisApp
         ''' Records that the reminder already ran, but only if the forward was not cancelled.
         ''' ReplyAll and Send never set this flag.
         ''' </summary>
-        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean) Handles _MsItem.Forward
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         ''' <summary>
         ''' Refreshes the open task pane when the categories change. Changes to any other property
         ''' are ignored.
         ''' </summary>
-        Private Sub _MsItem_PropertyChange(ByVal Name As String)
+        Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
             Try
                 If Name = "Categories" Then
                     ' When no inspector is registered under _Key, AppIns is Nothing and the next
@@ -270,32 +269,32 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
             Try
                 BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
         End Sub
-        Private Sub _MsItem_Send(ByRef Cancel As Boolean)
+        Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
             Try
                 BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -329,7 +328,7 @@ Partial Class ThisApp
                 _Key = key
 
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
 
@@ -372,7 +371,7 @@ Partial Class ThisApp
                         _CatReminder = Nothing
 
                     Catch ex As System.Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
 
                 End If
@@ -403,7 +402,7 @@ Partial Class ThisApp
         ''' Same close rules as JournalItem: an unsaved item always prompts, and a stored item
         ''' prompts only if Reply or Forward has not already done so.
         ''' </summary>
-        Private Sub _MsItem_Close(ByRef Cancel As Boolean)
+        Private Sub _MsItem_Close(ByRef Cancel As Boolean) Handles _MsItem.Close
             'When sending an item while another is open the send event is raised and then
             'the close event of the other item is risen, which saves that old item!!
             Dim Saved As Boolean
@@ -431,26 +430,26 @@ Partial Class ThisApp
 
                     End If
                 Catch ex As System.Exception
-                    Log.WriteMsg(ex)
+                    PrideTor.Log.WriteMsg(ex)
                     Cancel = False
                 End Try
             End If
         End Sub
 
-        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean) Handles _MsItem.Forward
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         ''' <summary>
         ''' Only a change to Categories refreshes the pane, and only while the pane is visible.
         ''' </summary>
-        Private Sub _MsItem_PropertyChange(ByVal Name As String)
+        Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
             Try
                 If Name = "Categories" Then
                     Dim AppIns = Me.GetAppInspector
@@ -463,27 +462,27 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
             Try
                 BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Private Sub _MsItem_Send(ByRef Cancel As Boolean)
+        Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
             ' When DeleteAfterSubmit is True, Outlook keeps no sent copy, so there is nothing left
             ' to carry the categories and no reminder is shown.
             Try
@@ -498,7 +497,7 @@ Partial Class ThisApp
 
                 If _MsItem.DeleteAfterSubmit = False Then BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -524,7 +523,7 @@ Partial Class ThisApp
                 _Key = key
 
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
 
@@ -562,7 +561,7 @@ Partial Class ThisApp
 
 
                     Catch ex As System.Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
 
                 End If
@@ -607,7 +606,7 @@ Partial Class ThisApp
 
 
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
 
@@ -646,7 +645,7 @@ Partial Class ThisApp
                         _CatReminder = Nothing
 
                     Catch ex As System.Exception
-                        Log.WriteMsg(ex)
+                        PrideTor.Log.WriteMsg(ex)
                     End Try
 
                 End If
@@ -677,7 +676,7 @@ Partial Class ThisApp
         ''' Same close rules as JournalItem. A failure while reading Saved, or while prompting,
         ''' leaves Cancel False so the close proceeds.
         ''' </summary>
-        Private Sub _MsItem_Close(ByRef Cancel As Boolean)
+        Private Sub _MsItem_Close(ByRef Cancel As Boolean) Handles _MsItem.Close
             'When sending an item while another is open the send event is raised and then
             'the close event of the other item is risen, which saves that old item!!
             Dim Saved As Boolean
@@ -706,7 +705,7 @@ Partial Class ThisApp
 
                     End If
                 Catch ex As System.Exception
-                    Log.WriteMsg(ex)
+                    PrideTor.Log.WriteMsg(ex)
                     Cancel = False
                 End Try
             End If
@@ -716,21 +715,21 @@ Partial Class ThisApp
         ''' The flag is set only when the forward was not cancelled. A cancelled forward leaves it
         ''' False, so closing later still prompts.
         ''' </summary>
-        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Forward(ByVal Forward As Object, ByRef Cancel As Boolean) Handles _MsItem.Forward
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
         ''' <summary>
         ''' A missing inspector makes AppIns Nothing. The resulting exception is only logged, and
         ''' the pane stays as it was.
         ''' </summary>
-        Private Sub _MsItem_PropertyChange(ByVal Name As String)
+        Private Sub _MsItem_PropertyChange(ByVal Name As String) Handles _MsItem.PropertyChange
             Try
                 If Name = "Categories" Then
                     Dim AppIns = Me.GetAppInspector
@@ -743,32 +742,32 @@ Partial Class ThisApp
                     End If
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_Reply(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.Reply
             Try
                 BeforeClose(Cancel)
                 If Not Cancel Then
                     _DontCallCategorizerAgain = True
                 End If
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
-        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
+        Private Sub _MsItem_ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean) Handles _MsItem.ReplyAll
             Try
                 BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
         End Sub
-        Private Sub _MsItem_Send(ByRef Cancel As Boolean)
+        Private Sub _MsItem_Send(ByRef Cancel As Boolean) Handles _MsItem.Send
             Try
                 BeforeClose(Cancel)
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
@@ -794,7 +793,7 @@ Partial Class ThisApp
                 _Key = key
 
             Catch ex As System.Exception
-                Log.WriteMsg(ex)
+                PrideTor.Log.WriteMsg(ex)
             End Try
 
 

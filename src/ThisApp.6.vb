@@ -194,7 +194,7 @@ Partial Class ThisApp
     ''' PropertyChange both find the inspector through it.
     ''' </summary>
     Private Function GetVbInspector() As PrideTorOutlook.Inspector
-        Return PrideTorOutlook.Inspectors(_Key)
+        Return PrideTorOutlook.Inspectors.Item(_Key)
     End Function
 
     Private Function GetAppInspector() As ThisApp.Inspector
@@ -407,7 +407,7 @@ Partial Class ThisApp
     End Sub
 
     Private Function GetVbInspector() As PrideTorOutlook.Inspector
-        Return PrideTorOutlook.Inspectors(_Key)
+        Return PrideTorOutlook.Inspectors.Item(_Key)
     End Function
 
     Private Function GetAppInspector() As ThisApp.Inspector
@@ -606,7 +606,7 @@ Partial Class ThisApp
     End Sub
 
     Private Function GetVbInspector() As PrideTorOutlook.Inspector
-        Return PrideTorOutlook.Inspectors(_Key)
+        Return PrideTorOutlook.Inspectors.Item(_Key)
     End Function
 
     Private Function GetAppInspector() As ThisApp.Inspector
@@ -805,7 +805,7 @@ Partial Class ThisApp
     End Sub
 
     Private Function GetVbInspector() As PrideTorOutlook.Inspector
-        Return PrideTorOutlook.Inspectors(_Key)
+        Return PrideTorOutlook.Inspectors.Item(_Key)
     End Function
 
     Private Function GetAppInspector() As ThisApp.Inspector

@@ -225,7 +225,7 @@ Friend Class Categories
         Dim App As Application = ThisApp.Application
         If App.UndoRedoRuns Then
             For i As Integer = 1 To oNew.MemberCount(True)
-                Member = oNew.OutlookItem(i, True)
+                Member = oNew.Member(i, True)
                 Member.Changed = True
                 Raise_MemberAdd(oNew, Member)
             Next
@@ -287,7 +287,7 @@ Friend Class Categories
                 MemberList = New Collection
                 If OldCategory.MemberCount(True) <> 0 Then
                     For i As Integer = 1 To OldCategory.MemberCount(True)
-                        Member = OldCategory.OutlookItem(i, True)
+                        Member = OldCategory.Member(i, True)
                         MemberList.Add(Member)
                     Next
                 End If
@@ -397,7 +397,7 @@ Friend Class Categories
         Try
 
             _List.Clear()
-            _FilteredList.Clear()
+            If _FilteredList IsNot Nothing Then _FilteredList.Clear()
             _PendingChanges = New SyncLists
             _FilterSettings.Reset()
 
@@ -466,7 +466,7 @@ Friend Class Categories
                     For i As Integer = 1 To ColCat.Count
                         Cat = ColCat.Item(i)
                         For j As Integer = 1 To Cat.MemberCount(False)
-                            Registry.Add(Cat.OutlookItem(j, False).ID)
+                            Registry.Add(Cat.Member(j, False).ID)
                         Next
                     Next
                     Return Registry.Count
@@ -779,7 +779,7 @@ Friend Class Categories
     ''' Returns the category from the currently active list
     ''' </summary>
     ''' <param name="index">Index value</param>
-    Friend ReadOnly Property Item(ByVal index As Integer, Optional ByVal IgnoreFilter As Boolean = False) As Category
+    Default Friend ReadOnly Property Item(ByVal index As Integer, Optional ByVal IgnoreFilter As Boolean = False) As Category
         Get
             Dim List As Collection = GetList(IgnoreFilter)
             ' An index above the count returns Nothing.
@@ -795,7 +795,7 @@ Friend Class Categories
     ''' Returns the category from the currently active list
     ''' </summary>
     ''' <param name="key">Name or ID</param>
-    Friend ReadOnly Property Item(ByVal key As String, Optional ByVal IgnoreFilter As Boolean = False) As Category
+    Default Friend ReadOnly Property Item(ByVal key As String, Optional ByVal IgnoreFilter As Boolean = False) As Category
         Get
             Dim List As Collection = GetList(IgnoreFilter)
             ' Collection keys ignore case.
@@ -926,17 +926,17 @@ Friend Class Categories
             'Prep Add/Edit for the MasterList Object
             Select Case oCat.Status
                 'case New
-                Case Category.CategoryStatusEnum.Added
+                Case CategoryListItem.CategoryStatusEnum.Added
                     PendingAddedCats.Append(oCat.GetCategoryListItem())
                     'Case Modified
-                Case Category.CategoryStatusEnum.Edited
+                Case CategoryListItem.CategoryStatusEnum.Edited
                     If PendingDeletedCats.Item(oCat.Name) Is Nothing Then
                         PendingEditedCats.Append(oCat.GetCategoryListItem())
                     End If
             End Select
 
             'Update private and public categories
-            If oCat.Status <> Category.CategoryStatusEnum.OK Then
+            If oCat.Status <> CategoryListItem.CategoryStatusEnum.OK Then
                 PrivCats.Update(oCat.Name, oCat.IsPrivate)
             End If
 
@@ -1353,7 +1353,7 @@ Friend Class Categories
 
             ' Entries deleted on the server leave public categories in the list but mark them
             ' as outside the master list. Private categories stay unchanged.
-            If RefImported.Status = Category.CategoryStatusEnum.Deleted Then
+            If RefImported.Status = CategoryListItem.CategoryStatusEnum.Deleted Then
 
                 oCat = Item(RefImported.Name, True)
                 If DoUpdateCategory(oCat) Then

@@ -172,9 +172,9 @@ Partial Friend Class ThisApp
                 Case 12002 : Value = "Please, first save all changes in the main dialog."
                 Case 12003 : Value = "Search List"
                 Case 12004 : Value = "Dear customer, this trial version supports importing of up to 10 categories." & vbCrLf & _
-                                     "#0 categories were not imported."
+                                     "{0} categories were not imported."
                 Case 12006 : Value = "The file type is not supported. Please select an xml file."
-                Case 12007 : Value = "The list cannot be dispayed."
+                Case 12007 : Value = "The list cannot be displayed."
 
                 Case 13000 : Value = "*All categories"
                 Case 13001 : Value = "*Last used"
@@ -358,23 +358,23 @@ Partial Friend Class ThisApp
                 ' text used here must not contain an apostrophe, '<' or '&', or the ribbon XML
                 ' will not parse.
                 Value &= ("<tab id='PrideTor_" & ThisApp.ProjectId & "' " & _
-                                "label='" & ThisApp.GetResource(2000) & "'>")
+                                "label='" & GetResource(2000) & "'>")
                 Value &= ("<group id='Categories' " & _
-                                  "label='" & ThisApp.GetResource(2001) & "'>")
+                                  "label='" & GetResource(2001) & "'>")
                 ' Button IDs match the control names used in GetControls, so both menu kinds
                 ' report the same names to their click handlers.
                 Value &= "<button id='ShowTools'"
-                Value &= (" label='" & ThisApp.GetResource(2002) & "'")
+                Value &= (" label='" & GetResource(2002) & "'")
                 Value &= " size='large'"
                 Value &= " visible='true'"
                 Value &= " enabled='true'"
                 Value &= " onAction='MyButtonClick'"
                 Value &= " imageMso='CategorizeMenu'"
-                Value &= (" screentip='" & ThisApp.GetResource(2003) & "'")
+                Value &= (" screentip='" & GetResource(2003) & "'")
                 Value &= "/>"
 
                 Value &= "<button id='CategoryGroups'"
-                Value &= (" label='" & ThisApp.GetResource(2007) & "'")
+                Value &= (" label='" & GetResource(2007) & "'")
                 Value &= " size='normal'"
                 Value &= " visible='true'"
                 Value &= " enabled='true'"
@@ -383,21 +383,21 @@ Partial Friend Class ThisApp
                 ' looks them up by name on the ribbon callback object, so renaming either side
                 ' breaks the link.
                 Value &= " getImage='GetImage'"
-                Value &= (" screentip='" & ThisApp.GetResource(2008) & "'")
+                Value &= (" screentip='" & GetResource(2008) & "'")
                 Value &= "/>"
 
                 Value &= "<button id='QuickCats'"
-                Value &= (" label='" & ThisApp.GetResource(2004) & "'")
+                Value &= (" label='" & GetResource(2004) & "'")
                 Value &= " size='normal'"
                 Value &= " visible='true'"
                 Value &= " enabled='true'"
                 Value &= " onAction='MyButtonClick'"
                 Value &= " getImage='GetImage'"
-                Value &= (" screentip='" & ThisApp.GetResource(2005) & "'")
+                Value &= (" screentip='" & GetResource(2005) & "'")
                 Value &= "/>"
 
                 Value &= "<button id='Settings'"
-                Value &= (" label='" & ThisApp.GetResource(2006) & "'")
+                Value &= (" label='" & GetResource(2006) & "'")
                 Value &= " size='normal'"
                 Value &= " visible='true'"
                 Value &= " enabled='true'"
@@ -407,10 +407,10 @@ Partial Friend Class ThisApp
                 Value &= "</group>"
 
                 Value &= ("<group id='Tools' " & _
-                                  "label='" & ThisApp.GetResource(2012) & "'>")
+                                  "label='" & GetResource(2012) & "'>")
 
                 Value &= "<button id='About'"
-                Value &= (" label='" & ThisApp.GetResource(2013) & "'")
+                Value &= (" label='" & GetResource(2013) & "'")
                 Value &= " size='normal'"
                 Value &= " visible='true'"
                 Value &= " onAction='MyButtonClick'"
@@ -418,26 +418,26 @@ Partial Friend Class ThisApp
                 Value &= "/>"
 
                 Value &= "<button id='License'"
-                Value &= (" label='" & ThisApp.GetResource(2017) & "'")
+                Value &= (" label='" & GetResource(2017) & "'")
                 Value &= " size='normal'"
                 Value &= " visible='true'"
                 Value &= " onAction='MyButtonClick'"
                 Value &= " imageMso='BrowseSelector'"
-                Value &= (" screentip='" & ThisApp.GetResource(2018) & "'")
+                Value &= (" screentip='" & GetResource(2018) & "'")
                 Value &= "/>"
 
                 Value &= "<button id='Support'"
-                Value &= (" label='" & ThisApp.GetResource(2015) & "'")
+                Value &= (" label='" & GetResource(2015) & "'")
                 Value &= " size='normal'"
                 Value &= " visible='true'"
                 Value &= " onAction='MyButtonClick'"
                 Value &= " imageMso='BrowseSelector'"
-                Value &= (" screentip='" & ThisApp.GetResource(2016) & "'")
+                Value &= (" screentip='" & GetResource(2016) & "'")
                 Value &= "/>"
 
 
                 Value &= "<button id='Help'"
-                Value &= (" label='" & ThisApp.GetResource(2014) & "'")
+                Value &= (" label='" & GetResource(2014) & "'")
                 Value &= " size='normal'"
                 Value &= " visible='true'"
                 Value &= " onAction='MyButtonClick'"
@@ -448,7 +448,7 @@ Partial Friend Class ThisApp
                 ' issues.
                 If PrideTorOutlook.SupportedVersionChecker.Issues Then
                     Value &= ("<group id='NewsBoard' " & _
-                                      "label='" & ThisApp.GetResource(2020) & "'>")
+                                      "label='" & GetResource(2020) & "'>")
                     Value &= "<button id='News1'"
                     Value &= " getLabel='GetLabel'"
                     Value &= " size='large'"

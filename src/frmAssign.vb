@@ -1,6 +1,6 @@
 Imports C1.Win.C1FlexGrid
-Imports PrideTor.ControlsTT
-Imports PrideTor.Language
+Imports CategoryManager.PrideTor.ControlsTT
+Imports CategoryManager.PrideTor.Language
 
 Partial Friend Class frmAssign
     Inherits System.Windows.Forms.Form
@@ -34,7 +34,7 @@ Partial Friend Class frmAssign
 
 #End Region
 
-    Friend ReadOnly Property FlexGrids() As Control()
+    Friend ReadOnly Property FlexGrids() As Control() Implements PrideTor.IFormSize.FlexGrids
         Get
             Return Nothing
         End Get
@@ -381,7 +381,7 @@ Partial Friend Class frmAssign
 
 #End Region
 
-    ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular
+    ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular, PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

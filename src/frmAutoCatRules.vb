@@ -4,7 +4,7 @@ Option Infer Off
 Imports C1.Win.C1FlexGrid
 Imports C1.Win.C1FlexGrid.Classic
 Imports Microsoft.Office.Interop
-Imports PrideTor.ControlsTT
+Imports CategoryManager.PrideTor.ControlsTT
 
 ''' <summary>
 ''' Lists the mailbox rules with checkboxes and records which of them belong in the
@@ -299,7 +299,7 @@ Friend Class frmAutoCatRules : Implements PrideTor.IControlResource, PrideTor.IF
         _isLoaded = True
     End Sub
 
-    Public ReadOnly Property Formular() As Form Implements PrideTor.IFormSize.Formular
+    Public ReadOnly Property Formular() As Form Implements PrideTor.IFormSize.Formular, PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

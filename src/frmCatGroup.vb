@@ -1,5 +1,5 @@
-Imports PrideTor.Log
-Imports PrideTor.ControlsTT
+Imports CategoryManager.PrideTor.Log
+Imports CategoryManager.PrideTor.ControlsTT
 
 ''' <summary>
 ''' Asks for the name of a new category group.
@@ -75,7 +75,7 @@ Friend Class frmCatGroup
 		_isLoaded = True
 	End Sub
 
-	ReadOnly Property Formular() As System.Windows.Forms.Form
+	ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
 		Get
 			Return Me
 		End Get

@@ -99,7 +99,7 @@ Friend Class frmCategory
                     _InMasterlistChanged = True
                 Else
                     For i = 1 To _EditList.Count
-                        eCat = _Categories(_EditList(i), True)
+                        eCat = _Categories(_EditList.Item(i), True)
 
                         If i = 1 Then
                             _Color = eCat.Color
@@ -156,9 +156,9 @@ Friend Class frmCategory
                         CatName = "(Mixed)"
                         _LockNames = True
                     ElseIf _EditList.Count = 1 Then
-                        CatName = _EditList(1)
+                        CatName = _EditList.Item(1)
                     ElseIf _AddList.Count = 1 Then
-                        CatName = _AddList(1)
+                        CatName = _AddList.Item(1)
                     End If
 
                     txtNew.Text = CatName
@@ -319,7 +319,7 @@ Friend Class frmCategory
                         Return
                     End If
 
-                    nameChanged = _EditList(1) <> EditCatName
+                    nameChanged = _EditList.Item(1) <> EditCatName
                 End If
 
                 ' Cancel holds what LockEdit returned. UnlockEdit is called only when it is True,
@@ -340,7 +340,7 @@ Friend Class frmCategory
                 ' Its new name moves to the end of _EditList, which is the list that gets
                 ' returned.
                 If nameChanged Then
-                    EditCat = _Categories(_EditList(1), True)
+                    EditCat = _Categories(_EditList.Item(1), True)
                     NewCat = _Categories.RenameCategory(EditCat, EditCatName, chkMasterlist.Checked, IsPrivate, _Color)
                     _EditList.Remove(1)
                     _EditList.Add(NewCat.Name)
@@ -348,7 +348,7 @@ Friend Class frmCategory
                     ' Only properties whose changed flag is set are written. A mixed value the
                     ' user left alone stays as it was on each category.
                     For i = 1 To _EditList.Count
-                        NewCat = _Categories(_EditList(i), True)
+                        NewCat = _Categories(_EditList.Item(i), True)
 
                         If _InMasterlistChanged Then
                             NewCat.InMasterlist = chkMasterlist.Checked
@@ -364,7 +364,7 @@ Friend Class frmCategory
                     Next
 
                     For i = 1 To _AddList.Count
-                        NewCatName = _AddList(i)
+                        NewCatName = _AddList.Item(i)
                         ' New entries take the dialog's values and are added to _EditList, so the
                         ' caller receives them with the edited ones.
                         NewCat = _Categories.Add(NewCatName, chkMasterlist.Checked, IsPrivate, "", _Color, -2)
@@ -518,12 +518,12 @@ Friend Class frmCategory
                 cmdColor.Enabled = True
             Else
                 Select Case _Permissions.SelectedCategoryTypes
-                    Case MasterlistPermissions.CategoryType.Private
+                    Case MasterlistPermissions.CategoryType.PrivateOnly
                         txtNew.Enabled = _PrivatePermission.EditNameAllowed
                         chkMasterlist.Enabled = _PrivatePermission.DelAllowed
                         chkPrivate.Enabled = _Permissions.AllAddAllowed
                         cmdColor.Enabled = _PrivatePermission.EditColorAllowed
-                    Case MasterlistPermissions.CategoryType.Public
+                    Case MasterlistPermissions.CategoryType.PublicOnly
                         txtNew.Enabled = _PublicPermission.EditNameAllowed
                         chkMasterlist.Enabled = _PublicPermission.DelAllowed
                         chkPrivate.Enabled = _PrivatePermission.AddAllowed And _PublicPermission.DelAllowed
@@ -562,7 +562,7 @@ Friend Class frmCategory
         _isLoaded = True
     End Sub
 
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

@@ -1,4 +1,4 @@
-Imports PrideTor.ControlsTT
+Imports CategoryManager.PrideTor.ControlsTT
 
 ''' <summary>
 ''' Asks whether the item just read should get a category. All texts come from GetResource, where
@@ -87,7 +87,7 @@ Friend Class frmCategoryReminder
 		_IsLoaded = True
 	End Sub
 
-	ReadOnly Property Formular() As System.Windows.Forms.Form
+	ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
 		Get
 			Return Me
 		End Get
@@ -240,6 +240,8 @@ Friend Class frmCategoryReminder
 					'-------- Englisch -----------------------
 				Case 12000
 					Result = " Categorize {0}"
+				Case 12001
+					Result = "&OK"
 				Case 12002
 					Result = "&No"
 				Case 12003

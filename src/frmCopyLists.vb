@@ -6,8 +6,9 @@ Imports System.ComponentModel
 Imports System.Text
 Imports System.Xml
 Imports Microsoft.Office.Interop
-Imports PrideTor
-Imports PrideTor.ControlsTT
+Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports CategoryManager.PrideTor
+Imports CategoryManager.PrideTor.ControlsTT
 Imports Redemption
 
 Friend Class frmCopyLists
@@ -307,9 +308,26 @@ Friend Class frmCopyLists
 
 #End Region
 
+    Private Enum Text_ID
+        txtForm = 2000
+        txtOK
+        txtCancel
+        txtListIntro
+        txtSourceHelp
+        txtTargetHelp
+        txtMsgListCopied
+        txtPickSource
+        txtPickTarget
+        txtMsgConDiff
+        txtMsgConEqual
+        txtMsgReplaceList
+        txtMsgConList
+        txtMsgNoList
+    End Enum
+
 #Region "  interface IControlResource"
 
-    Public ReadOnly Property Formular() As Windows.Forms.Form
+    Public ReadOnly Property Formular() As Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get
@@ -371,8 +389,8 @@ Friend Class frmCopyLists
                 Case Text_ID.txtMsgListCopied + 10000 : h = "The list has been copied."
 
 
-                Case Text_ID.txtPickSource + 10000 : h = "Quellverzeichnis wählen"
-                Case Text_ID.txtPickTarget + 10000 : h = "Zielverzeichnis wählen"
+                Case Text_ID.txtPickSource + 10000 : h = "Select source folder"
+                Case Text_ID.txtPickTarget + 10000 : h = "Select target folder"
 
                 Case Text_ID.txtMsgConDiff + 10000 : h = "The lists are different"
                 Case Text_ID.txtMsgConEqual + 10000 : h = "The lists are equal"

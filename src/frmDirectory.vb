@@ -177,7 +177,7 @@ Friend Class frmDirectory
 
 #Region " PrideTor.IControlResource implementation "
 
-  Public ReadOnly Property Formular() As System.Windows.Forms.Form
+  Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
     Get
       Return Me
     End Get

@@ -220,7 +220,7 @@ Partial Class frmMain
         Me.mnuDelete.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDelFromItem, Me.mnuDelFromML})
         Me.mnuDelete.Name = "mnuDelete"
         Me.mnuDelete.Size = New System.Drawing.Size(210, 22)
-        Me.mnuDelete.Text = "Outlookordner"
+        Me.mnuDelete.Text = "Löschen"
         '
         'mnuDelFromItem
         '

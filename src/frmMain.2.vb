@@ -1,13 +1,11 @@
 Imports Microsoft.Office.Interop
-Imports Microsoft.Office.Interop.Outlook
+Imports OlItemType = Microsoft.Office.Interop.Outlook.OlItemType
 Imports Microsoft.Office.Core
-Imports PrideTor
+Imports CategoryManager.PrideTor
 Imports C1.Win.C1FlexGrid.Classic
 Imports C1.Win.C1FlexGrid
-Imports PrideTorFlexGrid
-Imports PrideTorControls
-Imports ThisApp.CommonConstants
-Imports CategoryManager.DateTimeExtension
+Imports CategoryManager.PrideTorFlexGrid
+Imports CategoryManager.ThisApp.CommonConstants
 Imports Redemption
 Partial Friend Class frmMain
    Inherits System.Windows.Forms.Form
@@ -474,7 +472,7 @@ Partial Friend Class frmMain
 #Region " Display Grid Toggles "
    Private Sub DisplayFilterSettings_Click( _
       ByVal sender As Object, _
-      ByVal e As System.EventArgs)
+      ByVal e As System.EventArgs) Handles mnuFilter.Click, tbFilter.Click
       '------------------------------------------------------------------------
       ' PURPOSE: Toggle Display Settings on/off
       '

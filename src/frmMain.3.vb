@@ -1,5 +1,5 @@
 Imports C1.Win.C1FlexGrid
-Imports PrideTor
+Imports CategoryManager.PrideTor
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
 Partial Friend Class frmMain
@@ -233,7 +233,7 @@ Partial Friend Class frmMain
         End Get
     End Property
 
-    Private Sub FilterCatCount(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub FilterCatCount(ByVal sender As Object, ByVal e As EventArgs) Handles cboCompareCatCount.SelectedIndexChanged, udFilterCatCount.ValueChanged
         Dim [Operator] As Integer
         Dim Count As Integer
 
@@ -242,7 +242,7 @@ Partial Friend Class frmMain
                 ' The operator is the combo box's index, which is passed on unchanged to the
                 ' filter settings.
                 [Operator] = cboCompareCatCount.SelectedIndex
-                Count = Convert.ToInt32(udFilterCatCount.Value)
+                Count = System.Convert.ToInt32(udFilterCatCount.Value)
                 _FilterSettings.SetCategoryCount([Operator], Count)
                 DisplayMasterlist(DisplayAction.Filter, False)
             End If
@@ -252,7 +252,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub FilterItemType(ByVal sender As Object, ByVal e As ItemCheckEventArgs)
+    Private Sub FilterItemType(ByVal sender As Object, ByVal e As ItemCheckEventArgs) Handles lstItemFilter.ItemCheck
         Dim Selected As Boolean
         Dim i As Integer
         Dim Index As Integer
@@ -273,7 +273,7 @@ Partial Friend Class frmMain
                         lstItemFilter.SetItemChecked(i, Selected)
                     Next
                 End If
-                _FilterSettings.SetSelectedIndex(Index, Selected)
+                _FilterSettings(Index) = Selected
                 ' When one type changes, entry 0 is set to match whether every type is now
                 ' selected.
                 If Not (Index = 0) Then lstItemFilter.SetItemChecked(0, _FilterSettings.AllItemTypes)
@@ -293,7 +293,7 @@ Partial Friend Class frmMain
     ''' All category and member events do nothing while _BatchModeRuns is set, so a batch operation
     ''' does not refresh the grids once for every change.
     ''' </summary>
-    Private Sub _Categories_ItemAdd(ByVal Item As Category)
+    Private Sub _Categories_ItemAdd(ByVal Item As Category) Handles _Categories.ItemAdd
         Try
             If Not _BatchModeRuns Then
                 EditCategories(Item, True)
@@ -306,7 +306,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub _Categories_ItemChange(ByVal Item As Category)
+    Private Sub _Categories_ItemChange(ByVal Item As Category) Handles _Categories.ItemChange
         Dim ixMember As Integer
         Dim Member As OutlookItem
 
@@ -330,7 +330,7 @@ Partial Friend Class frmMain
     ''' A row that is not found, or a row at index 1 or below, is left in place. This is the same
     ''' threshold used by ctxCat_Opening and fgCat_DoubleClick.
     ''' </summary>
-    Private Sub _Categories_ItemRemove(ByVal Key As String)
+    Private Sub _Categories_ItemRemove(ByVal Key As String) Handles _Categories.ItemRemove
         Dim Row As Integer
 
         Try
@@ -347,7 +347,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub _Categories_MemberAdd(ByVal Item As Category, ByVal Member As OutlookItem)
+    Private Sub _Categories_MemberAdd(ByVal Item As Category, ByVal Member As OutlookItem) Handles _Categories.MemberAdd
 
         Try
             If Not _BatchModeRuns Then
@@ -361,7 +361,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub _Categories_MemberRemove(ByVal Item As Category, ByVal Member As OutlookItem)
+    Private Sub _Categories_MemberRemove(ByVal Item As Category, ByVal Member As OutlookItem) Handles _Categories.MemberRemove
         Try
             If Not _BatchModeRuns Then
                 UpdateDisplayMemberCount(Item)
@@ -378,7 +378,7 @@ Partial Friend Class frmMain
 
 #Region " Context menus "
 
-    Private Sub ctxCat_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub ctxCat_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ctxCat.Opening
         Dim Row As Integer
         Dim Rect As Rectangle
 
@@ -411,7 +411,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub ctxCopyItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ctxCopyItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ctxCopyItem.Click
         Try
             EditOutlookItemsCategories(False)
         Catch ex As Exception
@@ -423,7 +423,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub ctxDrop_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub ctxDrop_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ctxDrop.Opening
         Try
             PrideTor.ControlsTT.LabelContextMenu(Me, ctxDrop)
         Catch ex As Exception
@@ -434,7 +434,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub ctxItem_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub ctxItem_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ctxItem.Opening
         Dim Row As Integer
         Dim Rect As Rectangle
 
@@ -466,7 +466,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub ctxMoveItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ctxMoveItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ctxMoveItem.Click
         Try
             EditOutlookItemsCategories(True)
         Catch ex As Exception
@@ -477,7 +477,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub AddToML_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub AddToML_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ctxAddML.Click
         Try
             AddToMasterlist()
         Catch ex As Exception
@@ -488,7 +488,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub DelFromItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DelFromItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDelFromItem.Click, tbDelFromItem.Click, ctxDelFromItem.Click
         Try
             DeleteCategories(False)
         Catch ex As Exception
@@ -497,7 +497,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub DelFromML_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DelFromML_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDelFromML.Click, tbDelFromML.Click, ctxDelFromML.Click
         Try
             DeleteCategories(True)
         Catch ex As Exception
@@ -508,7 +508,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub DropDownClosed(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DropDownClosed(ByVal sender As Object, ByVal e As EventArgs) Handles tdFolder.DropDownClosed, tdDelete.DropDownClosed
         Try
             With DirectCast(sender, ToolStripDropDownButton)
                 .ToolTipText = _Tooltip
@@ -522,7 +522,7 @@ Partial Friend Class frmMain
     ''' DropDownClosed to restore. Because there is one shared field, only one drop-down can be open
     ''' at a time.
     ''' </summary>
-    Private Sub DropDownOpening(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DropDownOpening(ByVal sender As Object, ByVal e As EventArgs) Handles tdFolder.DropDownOpening, tdDelete.DropDownOpening
         Try
             With DirectCast(sender, ToolStripDropDownButton)
                 _Tooltip = .ToolTipText
@@ -532,7 +532,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub ctxOpenItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ctxOpenItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ctxOpenItem.Click
         Try
             OpenOutlookItem()
         Catch ex As Exception
@@ -543,7 +543,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub ctxCancelCat_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ctxCancelCat_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ctxCancelCat.Click, ctxCancelDragDrop.Click, ctxCancelItem.Click
 
         Try
 
@@ -560,7 +560,7 @@ Partial Friend Class frmMain
 
 #Region " Grid events "
 
-    Private Sub fgCat_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs)
+    Private Sub fgCat_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgCat.AfterRowColChange
         Try
             If Not _Reading AndAlso Not _IgnoreChangeEvent Then
                 ' Reacts only to a change of row. Changing only the column does not reselect the
@@ -573,7 +573,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgCat_AfterSelChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs)
+    Private Sub fgCat_AfterSelChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgCat.AfterSelChange
         Try
             If Not (_Reading OrElse _IgnoreChangeEvent) Then EnableControls()
         Catch ex As Exception
@@ -585,7 +585,7 @@ Partial Friend Class frmMain
     ''' AddItemNoCat, and reselects the category that was current before the sort. The Finally block
     ''' always restores drawing, even after an error.
     ''' </summary>
-    Private Sub fgCat_AfterSort(ByVal sender As System.Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs)
+    Private Sub fgCat_AfterSort(ByVal sender As System.Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs) Handles fgCat.AfterSort
         Dim Cat As Category
 
         Try
@@ -611,7 +611,7 @@ Partial Friend Class frmMain
     ''' is not sorted with the others. fgCat_AfterSort puts it back and turns drawing on again. If
     ''' this handler fails, drawing is restored here, because AfterSort may not run.
     ''' </summary>
-    Private Sub fgCat_BeforeSort(ByVal sender As System.Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs)
+    Private Sub fgCat_BeforeSort(ByVal sender As System.Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs) Handles fgCat.BeforeSort
         Dim Cat As Category
 
         Try
@@ -632,7 +632,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgCat_DoubleClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub fgCat_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles fgCat.DoubleClick
         Try
             ' Double-clicking rows at index 1 or below never opens the editor.
             If fgCat.MouseRow > 1 Then

@@ -1,14 +1,7 @@
-Imports PrideTorFlexGrid
-Imports PrideTor
-Imports PrideTor.PathControl
-Imports PrideTorUI.PathControl
-Imports PrideTorUiPathControl
-Imports CategoryManager.ConfigXml
-Imports PrideTorDb.SqlCe
-Imports PrideTorBuddy
+Imports CategoryManager.PrideTorFlexGrid
+Imports CategoryManager.PrideTor
 Imports PrideTorLicense
 Imports C1.Win.C1FlexGrid
-Imports PrideTorSyncWizard
 
 Partial Friend Class frmMain
     Inherits System.Windows.Forms.Form
@@ -23,7 +16,7 @@ Partial Friend Class frmMain
     '*********************************************************************************
     '*  Listen for drop events in the Category Grid
     '*--------------------------------------------------------------------------------
-    Private Sub fgCat_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub fgCat_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles fgCat.DragDrop
         ' Stays False when the drop opens the copy/move menu, so _DragItem survives for the menu's
         ' choice.
         Dim ResetDrag As Boolean
@@ -83,7 +76,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub fgCat_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub fgCat_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles fgCat.DragOver
         Try
             If _DragItem Is Nothing = False Then
                 ' The cursor shows the effect chosen when the drag started, not one based on the
@@ -96,7 +89,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgCat_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub fgCat_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles fgCat.KeyDown
         Try
             Select Case e.KeyCode
                 Case Keys.Enter
@@ -132,7 +125,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub fgCat_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub fgCat_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgCat.MouseDown
         Try
             Dim R As Integer
 
@@ -173,7 +166,7 @@ Partial Friend Class frmMain
     '*********************************************************************************
     '*  Listen for grid events in the Item Grid
     '*--------------------------------------------------------------------------------
-    Private Sub fgItem_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs)
+    Private Sub fgItem_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgItem.AfterRowColChange
         Try
             If _Reading = True Then Exit Sub
 
@@ -192,7 +185,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub fgItem_AfterSort(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs)
+    Private Sub fgItem_AfterSort(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs) Handles fgItem.AfterSort
         Try
             ' Records column and order on every sort, even when drawing was not turned off.
             _SortItems = New SortData(e.Col, e.Order)
@@ -210,7 +203,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_BeforeResizeColumn(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs)
+    Private Sub fgItem_BeforeResizeColumn(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles fgItem.BeforeResizeColumn
         ' cancel resize event for status column
         Try
             If e.Col = 0 Then e.Cancel = True
@@ -220,7 +213,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_BeforeSort(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs)
+    Private Sub fgItem_BeforeSort(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.SortColEventArgs) Handles fgItem.BeforeSort
         Try
             ' When sort events are ignored, no GridDraw is created and fgItem_AfterSort finds
             ' Nothing.
@@ -244,7 +237,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub fgItem_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles fgItem.DoubleClick
         Try
             ' Double-clicks on fixed header rows open nothing.
             If fgItem.MouseRow >= fgItem.FixedRows Then
@@ -262,7 +255,7 @@ Partial Friend Class frmMain
     ''' <summary>
     ''' The item grid is never a drop target. A drop back onto it only ends the drag.
     ''' </summary>
-    Private Sub fgItem_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub fgItem_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles fgItem.DragDrop
         Try
             ResetDragOperation()
 
@@ -270,7 +263,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub fgItem_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles fgItem.DragOver
         Try
             e.Effect = DragDropEffects.None
 
@@ -278,7 +271,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub fgItem_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles fgItem.KeyDown
         Try
             Select Case e.KeyCode
                 Case Keys.Enter
@@ -298,7 +291,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub fgItem_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub fgItem_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles fgItem.LostFocus
         Try
             ResetDragOperation()
 
@@ -306,7 +299,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub fgItem_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgItem.MouseDown
         Try
             Dim R As Integer
             ' No row selection or context menu handling while a drag is in progress.
@@ -344,7 +337,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub fgItem_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgItem.MouseMove
         Dim Effect As DragDropEffects
         Dim ITEMS As Collection
         Dim Row As Integer
@@ -386,7 +379,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub fgItem_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub fgItem_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgItem.MouseUp
         Try
             ResetDragOperation()
 
@@ -397,7 +390,7 @@ Partial Friend Class frmMain
     '*********************************************************************************
     '*  frmMain Menu Items
     '*--------------------------------------------------------------------------------
-    Private Sub mnuFileSave_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuFileSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSave.Click, tbFileSave.Click
         Try
             If ValidateEx() Then
                 SaveData()
@@ -413,7 +406,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub SelectFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SelectFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSelectFolder.Click, tbSelectFolder.Click, mnuEditFolder.Click, tbEditFolder.Click
 
         Dim bValidate As Boolean
         Try
@@ -439,7 +432,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub mnuRefresh_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuRefresh_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRefresh.Click, tbRefresh.Click
         Try
             ' validation not required
             If ValidateEx() AndAlso AskSaveChanges(False) Then
@@ -455,7 +448,7 @@ Partial Friend Class frmMain
     End Sub
 
 
-    Private Sub mnuCloseFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuCloseFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCloseFolder.Click, tbCloseFolder.Click
         Try
             ' validation not required
             If ValidateEx() AndAlso AskSaveChanges(False) Then
@@ -472,7 +465,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuCatGroups_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuCatGroups_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCatGroups.Click
         Dim bValidate As Boolean
         Try
             If ValidateEx() Then
@@ -492,7 +485,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub mnuMapFolders_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuMapFolders_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMapFolders.Click
         Dim Validate As Boolean
         Dim SyncWorker As SyncHelper = Nothing
         Dim SyncEnabled As Boolean
@@ -532,7 +525,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub mnuCopyList_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuCopyList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCopyList.Click
 
         Dim bValidate As Boolean
         Dim FM As frmCopyLists
@@ -550,7 +543,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuSettings_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuSettings_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSettings.Click
         Dim IR As DialogResult
         Try
             IR = ThisApp.Application.DisplaySettings(Nothing)
@@ -566,7 +559,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub mnuNewCat_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuNewCat_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNewCat.Click, tbNewCat.Click
         Try
             EditCategories(True, Nothing, Nothing, False)
         Catch ex As Exception
@@ -577,7 +570,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuEditCat_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuEditCat_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuEditCat.Click, tbEditCat.Click, ctxEdit.Click
         Try
             EditCategories(False, Nothing, Nothing, False)
         Catch ex As Exception
@@ -588,7 +581,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub Assign_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Assign_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAssign.Click, tbAssign.Click, ctxAssign.Click
         Try
             AssignCategory(True)
 
@@ -600,7 +593,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub Unassign_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Unassign_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUnassign.Click, tbUnassign.Click, ctxUnassign.Click
         Try
             AssignCategory(False)
 
@@ -612,7 +605,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuFind_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuFind_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFind.Click, tbFind.Click
         Try
             DisplayReplaceCategories()
 
@@ -624,7 +617,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuUndo_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuUndo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUndo.Click, tbUndo.Click
         Try
             Undo()
         Catch ex As Exception
@@ -635,7 +628,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuRedo_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuRedo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRedo.Click, tbRedo.Click
         Try
             Redo()
         Catch ex As Exception
@@ -646,7 +639,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuPrintCats_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuPrintCats_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuPrintCats.Click
         Try
             PrintCategories(True)
 
@@ -658,7 +651,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuExport_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuExport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExport.Click
         Try
             ExportMasterlist()
 
@@ -670,7 +663,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuImport_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuImport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuImport.Click
         Try
             ImportMasterlist()
 
@@ -682,7 +675,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuFileClose_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuFileClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileClose.Click
         Try
             Me.Close()
         Catch ex As Exception
@@ -691,7 +684,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub optInList_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub optInList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles optInListAll.Click, optInList.Click, optNotInList.Click
         ' Static flag: while this handler runs, nested Click events on it return at once.
         Static Recursive As Boolean
 
@@ -716,7 +709,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub optInUse_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub optInUse_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles optInUseAll.Click, optInUse.Click, optNotInUse.Click
         ' Static flag: while this handler runs, nested Click events on it return at once.
         Static Recursive As Boolean
 
@@ -744,7 +737,7 @@ Partial Friend Class frmMain
     '*********************************************************************************
     '*  Listen for sync changes
     '*--------------------------------------------------------------------------------
-    Private Sub _SyncHelper_DataChange()
+    Private Sub _SyncHelper_DataChange() Handles _SyncHelper.DataChange
         Try
             ' Sync events arriving before the form is loaded are ignored.
             If IsLoaded Then
@@ -758,7 +751,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
-    Private Sub _SyncHelper_StatusChange(ByVal state As SyncWorker.SyncState)
+    Private Sub _SyncHelper_StatusChange(ByVal state As SyncWorker.SyncState) Handles _SyncHelper.SyncStateChange
         Try
             If IsLoaded Then
                 ' Status is printed on every state change. Edit controls are re-enabled only when

@@ -17,7 +17,7 @@ Partial Friend Class frmMain
     ''' Saves the list height only when the user moves the splitter. Moves during loading, or while
     ''' _ignoreSplitterMove is set, are skipped so layout changes made in code are not persisted.
     ''' </summary>
-    Private Sub sp1_SplitterMoved(ByVal sender As Object, ByVal e As System.Windows.Forms.SplitterEventArgs)
+    Private Sub sp1_SplitterMoved(ByVal sender As Object, ByVal e As System.Windows.Forms.SplitterEventArgs) Handles spOuter.SplitterMoved
         If _isLoading OrElse _ignoreSplitterMove Then Return
         Try
             'Save distance
@@ -37,7 +37,7 @@ Partial Friend Class frmMain
     ''' 800 and the right panel collapsed, the width is 796. With the inner splitter at 300, the
     ''' width is 296. The height follows the outer splitter in the same way.
     ''' </summary>
-    Private Sub spInner_Resize(sender As Object, e As EventArgs)
+    Private Sub spInner_Resize(sender As Object, e As EventArgs) Handles spInner.Resize
         Try
             ' resize fgCat and lstItem as well (needed if window is maximized, etc.)
             Dim w As Integer
@@ -149,7 +149,7 @@ Partial Friend Class frmMain
                 Select Case Perm.SelectedCategoryTypes
                     ' A selection with no categories, or only categories that are neither public
                     ' nor private, leaves adding as the only allowed action.
-                    Case MasterlistPermissions.CategoryType.CatNoDefault, MasterlistPermissions.CategoryType.None ' or no categories selected
+                    Case MasterlistPermissions.CategoryType.DefaultType, MasterlistPermissions.CategoryType.None ' or no categories selected
                         Perm.DisallowAllExceptAdd()
                 End Select
 
@@ -204,7 +204,7 @@ Partial Friend Class frmMain
             Else
                 ' Old version without Permission-Manager
                 Select Case stat.selectedTypes
-                    Case MasterlistPermissions.CategoryType.CatNoDefault, MasterlistPermissions.CategoryType.None
+                    Case MasterlistPermissions.CategoryType.DefaultType, MasterlistPermissions.CategoryType.None
                         enab = False
                     Case MasterlistPermissions.CategoryType.Mixed
                         enab = True
@@ -366,7 +366,7 @@ Partial Friend Class frmMain
         _isLoaded = True
     End Sub
 
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IFormSize.Formular, PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

@@ -5,7 +5,7 @@ Option Infer Off
 Imports System.IO
 Imports Microsoft.Office.Interop
 Imports VB = Microsoft.VisualBasic
-Imports PrideTor
+Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports CategoryManager.frmMain
 Imports System.Collections.ObjectModel
 

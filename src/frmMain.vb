@@ -1,19 +1,6 @@
-Imports etcLib
-Imports XPTable.Models
-Imports XPTable.Events
-Imports XPTable.Editors
-Imports XPTable.Renderers
-Imports XPTable.Sorting
-Imports VBOutlookApp
-Imports Microsoft.Office.Interop.Outlook
 Imports Microsoft.Office.Interop
-Imports PrideTor
-Imports PrideTor.VBFolderPicker
-Imports PrideTor.VBDialogs
-Imports KeyHandler
-Imports PrideTor.VBSorting
-Imports PrideTor.PrideTorFlexGrid
-Imports PrideTor.Interfaces
+Imports CategoryManager.PrideTor
+Imports CategoryManager.PrideTorFlexGrid
 Imports C1.Win.C1FlexGrid.Classic
 
 Partial Friend Class frmMain

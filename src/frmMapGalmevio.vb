@@ -345,7 +345,7 @@ Friend Class frmMapGalmevio
 
         Dim ConfigFileFolder As String = PrideTor.Folder.GetFolderCommonAppData
         Dim ConfigFile As String = ConfigFileFolder & INI_NAME
-        Dim ini As New PrideTorTask.IniFile(PrideTorTask.IniFileTypes.Mixed, 1000, 3000)
+        Dim ini As New PrideTorTask.IniFile(3, 1000, 3000)
         Dim Key As String
         Dim KeyFound As Boolean
         Dim Section As String
@@ -389,7 +389,7 @@ Friend Class frmMapGalmevio
 
         Dim ConfigFileFolder As String = PrideTor.Folder.GetFolderCommonAppData
         Dim ConfigFile As String = ConfigFileFolder & INI_NAME
-        Dim ini As New PrideTorTask.IniFile(PrideTorTask.IniFileTypes.Mixed, 1000, 3000)
+        Dim ini As New PrideTorTask.IniFile(3, 1000, 3000)
         Dim Key As String
         Dim Section As String
 
@@ -583,7 +583,7 @@ Friend Class frmMapGalmevio
         _isLoaded = True
     End Sub
 
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             Return Me
         End Get

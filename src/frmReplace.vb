@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Imports PrideTor
+Imports CategoryManager.PrideTor
 
 Class frmReplace
     Implements IControlResource
@@ -324,7 +324,7 @@ Class frmReplace
         Dim i As Integer
         Dim newObj As Category = Nothing
         ' The new name is built before counting, from the name as it stood before renaming.
-        Dim sText As String = obj.Name.Replace(_Find, _Replace, True)
+        Dim sText As String = Replace(obj.Name, _Find, _Replace, True)
 
         ' changed value
         ' ----------------------------------------------
@@ -607,7 +607,7 @@ Class frmReplace
 #Region "Functions"
 
 
-    Public ReadOnly Property Formular() As System.Windows.Forms.Form
+    Public ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
         Get
             ' ----------------------------------------------------------------------
             ' returns the form itself
