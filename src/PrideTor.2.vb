@@ -631,22 +631,9 @@ Partial Friend Class PrideTor
                 ByVal sSection As String, _
                 ByVal sKey As String) As String
 
-            Dim sTemporary As String
-            Dim lLength As Integer
-            Dim DefaultStringBufferLength As Integer = 1024
-            ' With Declare, the API fills a ByVal String buffer in place. Values longer than 1023
-            ' characters come back cut to the buffer size.
-            sTemporary = New String(New Char, DefaultStringBufferLength)
-
-            lLength = GetPrivateProfileString(sSection, sKey, "", sTemporary, DefaultStringBufferLength, sFile)
-
-            ' The API returns the number of characters copied, without the terminating null. A
-            ' missing key yields the default "" and therefore 0.
-            If lLength > 0 Then
-                Return sTemporary.Substring(0, lLength)
-            End If
-
-            Return ""
+            ' Read through IniFileShared: kernel32's profile API is not there outside Windows. A
+            ' missing key yields "".
+            Return New IniFileShared(sFile).Item(sKey, "[" & sSection & "]")
 
         End Function
 
@@ -661,10 +648,13 @@ Partial Friend Class PrideTor
                 Dim iniFile As New PrideTor.File(sFile)
                 If Not iniFile.Directory.Exists Then iniFile.Directory.Create()
             End If
-            ' Passing Nothing to WritePrivateProfileString deletes the key, so Nothing is turned
-            ' into "" to store an empty value instead. The return value is nonzero on success.
+            ' Nothing is turned into "" to store an empty value. The return value is nonzero on
+            ' success.
             If sValue Is Nothing Then sValue = ""
-            Return WritePrivateProfileString(sSection, sKey, sValue, sFile)
+            Dim ini As New IniFileShared(sFile)
+            ini.Item(sKey, "[" & sSection & "]") = sValue
+            ini.Save()
+            Return 1
 
         End Function
 

@@ -237,6 +237,8 @@ Partial Class PrideTor
 
                     sf = st.GetFrame(num)
                     method = sf.GetMethod
+                    ' A native frame (as under Mono) has no method.
+                    If method Is Nothing Then Continue For
 
                     ' The "msg:" line is written only on the first frame of an exception whose
                     ' message differs from the one before. An exception with no frames adds no

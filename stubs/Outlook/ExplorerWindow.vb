@@ -373,7 +373,7 @@ Namespace Microsoft.Office.Interop.Outlook
                             _RefreshPending = False
                             Dim keep As List(Of Object) = _Explorer.Selection.Cast(Of Object)().ToList()
                             FillList(keep)
-                            FireSelectionChange()
+                            FireSelectionChange(True)
                         End Sub)
         End Sub
 
@@ -428,12 +428,13 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
 
         ''' <summary>
-        ''' Raises SelectionChange when the selected items differ from the last ones.
+        ''' Raises SelectionChange when the selected items differ from the last ones, or always after
+        ''' the list was refreshed because items changed (as Outlook does).
         ''' </summary>
-        Private Sub FireSelectionChange()
+        Private Sub FireSelectionChange(Optional always As Boolean = False)
             Dim now As List(Of Object) = _List.SelectedItems.Cast(Of ListViewItem)().Select(Function(li) li.Tag).ToList()
             ShowReading(now)
-            If now.Count = _LastSelection.Count AndAlso now.All(Function(o) _LastSelection.Contains(o)) Then Return
+            If Not always AndAlso now.Count = _LastSelection.Count AndAlso now.All(Function(o) _LastSelection.Contains(o)) Then Return
             _LastSelection = now
             _Explorer.OnSelectionChange(New List(Of Object)(now))
             _Explorer.CommandBars.RaiseOnUpdate()
