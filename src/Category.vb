@@ -500,10 +500,8 @@ Friend Class Category
           Case CategoryListItem.CategoryStatusEnum.Added
             _Status = Value
           Case CategoryListItem.CategoryStatusEnum.OK
-            ' Once any other status is stored, setting OK leaves it unchanged.
-            If _Status = CategoryListItem.CategoryStatusEnum.OK Then
-              _Status = Value
-            End If
+            ' Set after a save (Categories.ResetChildStatus).
+            _Status = Value
         End Select
 
         ' Any status other than OK marks the whole category list as changed.

@@ -98,6 +98,8 @@ Friend Class CategoryGroups
             For i As Integer = 1 To clfl.Count
                 cll.Append(clfl.Item(i).Copy)
             Next
+            ' Add made it Added, which Edited cannot overwrite.
+            cg.Status = CategoryListItem.CategoryStatusEnum.OK
             cg.Status = cl.Status
         End If
     End Sub

@@ -704,10 +704,9 @@ Partial Public Class QCCtrl
                             AddItem.IsPrivate = Item.IsPrivate
                         End If
 
-                        ' The tag name is the collection key, and keys compare without case. A
-                        ' repeated tag raises an ArgumentException that leaves this method;
-                        ' Finally still runs.
-                        AddList.Add(AddItem, AddItem.Name)
+                        ' The tag name is the collection key, and keys compare without case, so
+                        ' a repeated tag is added once.
+                        If Not AddList.Contains(AddItem.Name) Then AddList.Add(AddItem, AddItem.Name)
                     End If
                 End If
             Next

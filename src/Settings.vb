@@ -410,9 +410,11 @@ Friend Class Settings
                 _AutoCatFolder1StoreID = ""
                 _AutoCatFirstFolder = Nothing
             Else
-                ' Only the ids are kept here, and they are what WriteSettings_User persists.
+                ' Only the ids are kept here, and they are what WriteSettings_User persists. The
+                ' folder is looked up again from them.
                 _AutoCatFolder1EntryID = value.EntryID
                 _AutoCatFolder1StoreID = value.StoreID
+                _AutoCatFirstFolder = Nothing
             End If
         End Set
     End Property
@@ -438,6 +440,7 @@ Friend Class Settings
             Else
                 _AutoCatFolder2EntryID = value.EntryID
                 _AutoCatFolder2StoreID = value.StoreID
+                _AutoCatSecondFolder = Nothing
             End If
         End Set
     End Property

@@ -2121,8 +2121,9 @@ Friend Class SyncHelper
 
   ''' <summary>
   ''' Always hands back a new SyncLists through ExportLists. With two-way sync and an old direction
-  ''' of Export or Both, or with a changed master list path, every public category is added first,
-  ''' so the export carries the full public list.
+  ''' that sent nothing (None or Import), or with a changed master list path, every public
+  ''' category is added first, so the export carries the full public list. Sent every time, the
+  ''' full list would add back on the server what other users have deleted.
   ''' </summary>
   Private Function isExportRequired( _
     ByRef ExportLists As SyncLists _
@@ -2145,7 +2146,7 @@ Friend Class SyncHelper
 
     If config.SyncDirection = SyncWorker.SyncDirection.Both Then
       Select Case oldconfig.SyncDirection
-        Case SyncWorker.SyncDirection.Export, SyncWorker.SyncDirection.Both
+        Case SyncWorker.SyncDirection.None, SyncWorker.SyncDirection.Import
           IsRequired = True
       End Select
 

@@ -104,6 +104,7 @@ Friend Class SyncWorker
     Dim merged As New List(Of WorkerFile)
     Dim locker As PrideTor.FileLocker
     Dim content As String
+    Dim changed As Boolean
     Dim downloaded As Boolean
 
     If direction = SyncDirection.None OrElse server.CurrentListFullname.Length = 0 Then
@@ -132,15 +133,18 @@ Friend Class SyncWorker
       server.ServerSyncInfo.Read(server.SyncInfoFullname)
 
       If exportFiles.Count > 0 Then
-        content = Merge(content, exportFiles, merged, data)
-        If merged.Count > 0 Then
+        content = Merge(content, exportFiles, merged, changed, data)
+        ' Only a list that really changed is written and gets a new version, so exports that
+        ' repeat what the server has (a full export sends every public category) start no
+        ' download at the clients.
+        If changed Then
           locker.Write(content, False)
           SetNewVersion(server.ServerSyncInfo, data.UserId)
           server.ServerSyncInfo.Write(server.SyncInfoFullname)
-          For Each f As WorkerFile In merged
-            f.File.Delete()
-          Next
         End If
+        For Each f As WorkerFile In merged
+          f.File.Delete()
+        Next
 
       ElseIf Not server.ServerSyncInfo.Exists AndAlso content.Length > 0 Then
         ' A list put on the server without SyncInfo.ini gets one, so every client takes it once.
@@ -268,14 +272,15 @@ Friend Class SyncWorker
 
 #Region " Merge "
   ''' <summary>
-  ''' Applies the export files in order to the server list and returns the new list. A file that
-  ''' cannot be parsed goes to the error folder and is skipped; the files applied are added to
-  ''' merged.
+  ''' Applies the export files in order to the server list and returns the new list; changed
+  ''' tells whether it differs from the given one. A file that cannot be parsed goes to the error
+  ''' folder and is skipped; the files applied are added to merged.
   ''' </summary>
   Private Shared Function Merge( _
       ByVal content As String, _
       ByVal exportFiles As List(Of WorkerFile), _
       ByVal merged As List(Of WorkerFile), _
+      ByRef changed As Boolean, _
       ByVal data As SyncHelper.Data _
     ) As String
 
@@ -289,6 +294,7 @@ Friend Class SyncWorker
       doc.AppendChild(doc.CreateXmlDeclaration("1.0", "unicode", Nothing))
       doc.AppendChild(doc.CreateElement(ROOT_NAME))
     End If
+    Dim loaded As String = doc.InnerXml
     cats = GetChild(doc.DocumentElement, ROOT_CATEGORIES, True)
     groups = GetChild(doc.DocumentElement, ROOT_CATEGORYGROUPS, True)
 
@@ -323,6 +329,7 @@ Friend Class SyncWorker
       merged.Add(f)
     Next
 
+    changed = (doc.InnerXml <> loaded)
     Return doc.InnerXml
   End Function
 

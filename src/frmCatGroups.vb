@@ -3,7 +3,7 @@ Imports CategoryManager.PrideTor.ControlsTT
 ''' <summary>
 ''' Manages the private and public category groups: create, rename and delete groups and choose
 ''' their categories. Changes stay in memory until OK saves them (PrivateGroups.xml,
-''' PublicGroups.xml); Cancel undoes them with CancelUpdate.
+''' PublicGroups.xml); Cancel drops them again.
 ''' </summary>
 Friend Class frmCatGroups
     Implements PrideTor.IControlResource
@@ -180,49 +180,12 @@ Friend Class frmCatGroups
     ''' message 4801, and an existing name is refused.
     ''' </summary>
     Private Function CreateGroup(ByVal groups As CategoryGroups, ByVal Name As String) As CategoryGroup
-        Dim deleted As CategoryListItem
-        Dim cg As CategoryGroup
-        Dim cl As CategoryListItem
-
         Name = Name.Trim
         If Name.Length > 0 AndAlso groups.Item(Name) IsNot Nothing Then
             Throw New ThisApp.Exceptions.CategoryExistsException(Name)
         End If
-
-        ' A group of this name deleted in this dialog is still pending. Add drops its snapshot, so
-        ' the group is brought back from the snapshot with its members marked removed; Cancel
-        ' (CancelUpdate) can then still restore it and OK saves it empty.
-        deleted = groups.DeletedCategoryGroups.Item(Name)
-        cg = groups.Add(Name)
-        If deleted IsNot Nothing Then
-            For i As Integer = 1 To deleted.CategoryList.Count
-                cg.CategoryList.Append(deleted.CategoryList.Item(i).Copy)
-            Next
-            cg.Status = deleted.Status
-            For i As Integer = cg.CategoryList.Count To 1 Step -1
-                cl = cg.CategoryList.Item(i)
-                RemoveFromGroup(cg, cl.Name)
-            Next
-        End If
-        Return cg
+        Return groups.Add(Name)
     End Function
-
-    ''' <summary>
-    ''' A member added in this dialog is dropped at once; any other is only marked Deleted, so
-    ''' CancelUpdate can restore it.
-    ''' </summary>
-    Private Sub RemoveFromGroup(ByVal cg As CategoryGroup, ByVal Name As String)
-        Dim cl As CategoryListItem = cg.CategoryList.Item(Name)
-        If cl IsNot Nothing Then
-            Select Case cl.Status
-                Case CategoryListItem.CategoryStatusEnum.Deleted
-                Case CategoryListItem.CategoryStatusEnum.Added
-                    cg.RemoveCategory(Name, True)
-                Case Else
-                    cg.RemoveCategory(Name, False)
-            End Select
-        End If
-    End Sub
 
     ''' <summary>
     ''' Adds a master list category. Returns False for a private category in a public group.
@@ -232,26 +195,9 @@ Friend Class frmCatGroups
 
         If ml Is Nothing Then Return True
         If ml.IsPrivate AndAlso Not cg.IsPrivate Then Return False
-        AppendMember(cg, ml)
+        cg.Append(ml.Copy)
         Return True
     End Function
-
-    ''' <summary>
-    ''' New members are marked Added so that CancelUpdate removes them again; a member removed in
-    ''' this dialog is simply restored.
-    ''' </summary>
-    Private Sub AppendMember(ByVal cg As CategoryGroup, ByVal Source As CategoryListItem)
-        Dim cl As CategoryListItem = cg.CategoryList.Item(Source.Name)
-
-        If cl Is Nothing Then
-            cl = Source.Copy
-            cl.Status = CategoryListItem.CategoryStatusEnum.Added
-            cg.Append(cl)
-        ElseIf cl.Status = CategoryListItem.CategoryStatusEnum.Deleted Then
-            cl.Status = CategoryListItem.CategoryStatusEnum.OK
-            cg.Status = CategoryListItem.CategoryStatusEnum.Edited
-        End If
-    End Sub
 
     ''' <summary>
     ''' Saves both sets under the category lock and refreshes the task panes.
@@ -272,12 +218,20 @@ Friend Class frmCatGroups
     End Sub
 
     Private Sub CancelChanges()
+        CancelChanges(_PrivateGroups)
+        CancelChanges(_PublicGroups)
+    End Sub
+
+    ''' <summary>
+    ''' CancelUpdate drops the pending changes. It cannot bring back every group (one deleted after
+    ''' its members were changed, or one whose name was used again), so the groups are then read
+    ''' again from their file, which holds the state from before the dialog.
+    ''' </summary>
+    Private Sub CancelChanges(ByVal groups As CategoryGroups)
         Try
-            If _PrivateGroups IsNot Nothing AndAlso _PrivateGroups.Changed Then
-                _PrivateGroups.CancelUpdate(True)
-            End If
-            If _PublicGroups IsNot Nothing AndAlso _PublicGroups.Changed Then
-                _PublicGroups.CancelUpdate(True)
+            If groups IsNot Nothing AndAlso groups.Changed Then
+                groups.CancelUpdate(True)
+                ThisApp.Application.SyncHelper.LoadLocalCategoryGroups(groups)
             End If
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
@@ -349,7 +303,7 @@ Friend Class frmCatGroups
             For i As Integer = 1 To oldGroup.CategoryList.Count
                 cl = oldGroup.CategoryList.Item(i)
                 If cl.Status <> CategoryListItem.CategoryStatusEnum.Deleted Then
-                    AppendMember(newGroup, cl)
+                    newGroup.Append(cl.Copy)
                 End If
             Next
             groups.Remove(oldGroup.Name)
@@ -396,7 +350,7 @@ Friend Class frmCatGroups
                 Dim privateRefused As Boolean
                 For i As Integer = 0 To lstCategories.Items.Count - 1
                     If Not selection.Contains(CStr(lstCategories.Items(i))) Then
-                        RemoveFromGroup(cg, CStr(lstCategories.Items(i)))
+                        cg.RemoveCategory(CStr(lstCategories.Items(i)), True)
                     End If
                 Next
                 For i As Integer = 1 To selection.Count
@@ -421,7 +375,7 @@ Friend Class frmCatGroups
             Dim cg As CategoryGroup = CurrentGroup
             If cg Is Nothing Then Exit Sub
             For Each name As Object In lstCategories.SelectedItems
-                RemoveFromGroup(cg, CStr(name))
+                cg.RemoveCategory(CStr(name), True)
             Next
             ShowCategories()
         Catch ex As Exception

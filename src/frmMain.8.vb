@@ -149,7 +149,9 @@ Partial Friend Class frmMain
         optNotInList.Tag = New PrideTor.ControlsTT.ControlDescription(2027)
         fraViewItem.Tag = New PrideTor.ControlsTT.ControlDescription(2028)
         Label5.Tag = New PrideTor.ControlsTT.ControlDescription(2038)
-        ' Entry n of the combo box is the comparison n of FilterSettings.MatchCount.
+        ' Entry n of the combo box is the comparison n of FilterSettings.MatchCount; LabelControls
+        ' appends the entries.
+        cboCompareCatCount.Items.Clear()
         cboCompareCatCount.Tag = New PrideTor.ControlsTT.GridColDescription(0, 2200, 2201, 2202, 2203, 2204, 2205, 2206)
 
         ' Grid headers, by CatGrid and ItemGrid column
@@ -522,6 +524,10 @@ Partial Friend Class frmMain
             Names = fm.Display(True, Permissions, EditList, AddList, AddToMasterlist, Owner)
             If Names IsNot Nothing AndAlso Names.Count > 0 Then
                 ThisApp.Application.Categories.Save()
+                If IsLoaded Then
+                    EnableControls()
+                    PrintStatus()
+                End If
             End If
         Finally
             _CalledByQc = False

@@ -252,11 +252,7 @@ Friend Class frmOption
         s.AutoCatRules.Data = _AutoCatRules.Data
         s.AutoCatForUnknownAddress.Data = _AutoCatForUnknownAddress.Data
         s.AutoCatBlacklist.Data = _AutoCatBlacklist.Data
-        ' Setting a contact folder keeps only its ids; Nothing first drops the folder the settings
-        ' have cached, so the new one is opened when next read.
-        s.AutoCatFirstContactFolder = Nothing
         s.AutoCatFirstContactFolder = _Folder1
-        s.AutoCatSecondContactFolder = Nothing
         s.AutoCatSecondContactFolder = _Folder2
         s.AutoCatInbox2Folder = _Inbox2
 

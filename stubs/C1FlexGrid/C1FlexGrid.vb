@@ -1756,6 +1756,10 @@ Namespace C1.Win.C1FlexGrid
             End If
             If mapped AndAlso Not gc.ImageAndText Then text = ""
 
+            Dim sortMark As Boolean = i < _fixedRows AndAlso c = _sortCol AndAlso HeaderSorts AndAlso
+                (_explorerBar And ExplorerBarSettings.flexExSortShow) = ExplorerBarSettings.flexExSortShow
+            If sortMark Then content.Width = Math.Max(0, content.Width - 14)
+
             If text.Length > 0 Then
                 Dim flags As TextFormatFlags = TextFormatFlags.NoPrefix Or TextFormatFlags.NoPadding
                 If _wordWrap Then flags = flags Or TextFormatFlags.WordBreak Else flags = flags Or TextFormatFlags.SingleLine Or TextFormatFlags.EndEllipsis
@@ -1771,7 +1775,7 @@ Namespace C1.Win.C1FlexGrid
             End If
 
             ' Sort direction in the header.
-            If i < _fixedRows AndAlso c = _sortCol AndAlso (_explorerBar And ExplorerBarSettings.flexExSortShow) = ExplorerBarSettings.flexExSortShow AndAlso HeaderSorts Then
+            If sortMark Then
                 Dim cx As Integer = rect.Right - 9
                 Dim cy As Integer = rect.Top + rect.Height \ 2
                 Dim tri() As Point

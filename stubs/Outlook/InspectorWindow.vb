@@ -39,6 +39,7 @@ Namespace Microsoft.Office.Interop.Outlook
             BuildFields()
             TakeSnapshot()
             AddHandler _Item.PropertyChange, AddressOf Item_PropertyChange
+            AddHandler _Item.Written, AddressOf TakeSnapshot
         End Sub
 
         Protected Overrides Sub OnLoad(e As EventArgs)
@@ -280,6 +281,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
             MyBase.OnFormClosed(e)
             RemoveHandler _Item.PropertyChange, AddressOf Item_PropertyChange
+            RemoveHandler _Item.Written, AddressOf TakeSnapshot
             _Inspector.OnClose()
             ClosePanes()
         End Sub

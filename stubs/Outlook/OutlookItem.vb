@@ -20,6 +20,8 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Event ReplyAll(ByVal Response As Object, ByRef Cancel As Boolean)
         Public Event Forward(ByVal Forward As Object, ByRef Cancel As Boolean)
         Public Event PropertyChange(ByVal Name As String)
+        ''' <summary>Raised by Save; an open inspector takes the saved values as unchanged.</summary>
+        Friend Event Written()
 
         Private _Parent As Folder
         Private _Subject As String = ""
@@ -114,7 +116,8 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return _Categories
             End Get
             Set(value As String)
-                _Categories = If(value, "")
+                ' Outlook takes "," and ";" as separators and keeps the names joined by ", ".
+                _Categories = String.Join(", ", If(value, "").Split({","c, ";"c}).Select(Function(n) n.Trim()).Where(Function(n) n.Length > 0))
                 Changed("Categories")
             End Set
         End Property
@@ -135,6 +138,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Overridable Sub Save()
             LastModificationTime = Now
             Saved = True
+            RaiseEvent Written()
             If _Parent Is Nothing Then
                 Dim app As Application = Application.Running
                 If app Is Nothing Then Throw New InvalidOperationException("The item has no folder.")
