@@ -366,10 +366,11 @@ Friend Class Application
         ' Permissions are captured before the dialog and compared after s.Read, so a new
         ' permission set is only sent when it differs.
         oldPublicPermsission = New MasterlistPermissions
+        ' Taken before the dialog, because frmOption writes into these same settings.
+        oldMaxCountHitlist = s.MaxCountHitlist
         fmOption = New frmOption
         result = fmOption.Display(Owner)
         If result = DialogResult.OK Then
-          oldMaxCountHitlist = s.MaxCountHitlist
           s.Read(False)
 
           newPublicPermsission = New MasterlistPermissions

@@ -176,7 +176,8 @@ Friend Class AutoCategorizer
 		Dim n As Int32
 		For i As Int32 = 1 To rules.Count
 			rule = rules.Item(i)
-			If arr.Contains(rule.Name) = True Then
+			' A disabled rule runs only where the settings allow it.
+			If arr.Contains(rule.Name) = True AndAlso (rule.Enabled OrElse ThisApp.Settings.ExecuteDisabledRules) Then
 				rule.Execute()
 				n += 1
 				If n = rulesFound Then Exit Sub
@@ -190,7 +191,7 @@ Friend Class AutoCategorizer
 			If Me._Cancel = True Then Exit Sub
 			' While a batch is running, the timer is re-armed instead of starting a second pass.
 			If Me._Busy = True Then
-				Me.Timer.Start(ThisApp.Settings.DelayAutoCategorize, False, False)
+				Me.Timer.Start(Math.Max(1, ThisApp.Settings.DelayAutoCategorize), False, False)
 			Else
 				If Me._Startup = True Then
 					Me._Startup = False
@@ -208,7 +209,8 @@ Friend Class AutoCategorizer
 			' Every new item restarts the delay, so a burst of arrivals is processed together
 			' after a quiet period.
 			Me.Timer.Stopp()
-			Me.Timer.Start(ThisApp.Settings.DelayAutoCategorize, False, False)
+			' A timer takes no interval below 1 ms, so a delay of 0 starts at the next tick.
+			Me.Timer.Start(Math.Max(1, ThisApp.Settings.DelayAutoCategorize), False, False)
 		Catch ex As Exception
 			PrideTor.Log.WriteMsg(ex)
 		End Try

@@ -850,7 +850,12 @@ Partial Class PrideTor
             ' Level 2 requests REMOTE_NAME_INFO. Its three string pointers fill UNCPathStruct in
             ' field order. BufferSize is in bytes and is passed ByRef so the API can report the
             ' size it needs.
-            retVal = WNetGetUniversalName(Path, 2, pBuffer, BufferSize)
+            Try
+                retVal = WNetGetUniversalName(Path, 2, pBuffer, BufferSize)
+            Catch ex As DllNotFoundException
+                ' Without mpr.dll (not Windows) no mapped drive can be resolved.
+                retVal = -1
+            End Try
             If (retVal = 0) Then
                 Dim uncstr As New UNCPathStruct
                 ' The strings point into pBuffer, so the struct is read before anything else

@@ -155,7 +155,7 @@ Friend Class PrideTorLicenseForm
             ' state shows the licence count.
             If License.IsDemoExpired Then
                 lblLicense.Tag = New PrideTor.ControlsTT.ControlDescription(2014)
-            ElseIf License.IsDemo Then
+            ElseIf License.IsDemo(True) Then
                 ' No tag is set here. The label text comes from DisplayTrialRemaining after
                 ' LabelControls.
                 DisplayDaysRemaining = True
@@ -219,7 +219,7 @@ Friend Class PrideTorLicenseForm
             ' FreeBasic. Otherwise msg is shown in pnMsg.
             If DisplayLicenseInfo Then
 
-                If License.IsDemo Then
+                If License.IsDemo(True) Then
                     DisplayLicenseInfo = False  'in der Demoversion macht diese Info keinen Sinn
                 ElseIf License.IsStateSet(License.LicenseStateEnum.lsFreeBasic) Then
                     DisplayLicenseInfo = False  'in der FreeBasic-Version macht diese Info keinen Sinn
@@ -315,8 +315,9 @@ Friend Class PrideTorLicenseForm
                 ' DisplayTrialRemaining so the label shows the new day count.
                 License.ResetTrial(OpenFile.FileName)
                 License.Verify(False, False, True)
-                ' This overwrites lblLicense whatever the licence state is after the reset.
-                DisplayTrialRemaining()
+                ' The reset counts only once the activation server confirms it; until then an
+                ' expired trial stays expired.
+                If License.IsDemoExpired Then lblLicense.Text = GetResource(2014) Else DisplayTrialRemaining()
 
             Else
                 ' Reached when a file with a different name was typed into or picked from the

@@ -22,6 +22,8 @@ Friend Class PrideTorOutlook
             PrideTor.Outlook.MsOutlook = Host
             PrideTor.Outlook.MsSession = Host.GetNamespace("mapi")
             PrideTor.Dimdo.MsSession = PrideTor.Outlook.MsSession
+            ' The texts follow Outlook's user-interface language (German or English).
+            PrideTor.Language.LangId = Host.LanguageSettings.LanguageID(Microsoft.Office.Core.MsoAppLanguageID.msoLanguageIDUI)
 
         End Sub
 

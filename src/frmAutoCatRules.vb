@@ -88,7 +88,7 @@ Friend Class frmAutoCatRules : Implements PrideTor.IControlResource, PrideTor.IF
         fg.Rows = fg.FixedRows + row
 
         ' Spalten einfügen
-        fg.Cols = 3
+        fg.Cols = 2
 
         ' Fixierte Spalten entfernen
         fg.FixedCols = 0
@@ -114,11 +114,12 @@ Friend Class frmAutoCatRules : Implements PrideTor.IControlResource, PrideTor.IF
         ' Die Daten in das Grid füllen
         For i = 1 To row
 
-            ' Outlook's Rules collection is 1-based and the grid has no fixed rows, so rule i goes
-            ' to grid row i - 1 (rule 1 to row 0, rule 5 to row 4).
+            ' Outlook's Rules collection is 1-based and the grid has no fixed rows; the listed rules
+            ' fill the grid from row 0 in rule order, and the unused rows are cut off below.
             rule = _Rules.Item(i)
 
-            gridRow = i - 1
+            ' Only the rules that assign categories are listed.
+            If Not rule.Actions.AssignToCategory.Enabled Then Continue For
 
             If _AutoCatRules(rule.Name) Then
                 fg.SetCellCheck(gridRow, col_Check, CheckEnum.Checked)
@@ -130,8 +131,10 @@ Friend Class frmAutoCatRules : Implements PrideTor.IControlResource, PrideTor.IF
 
             ' Den Datensatz in die Grid RowData() einfügen
             fg.RowData(gridRow) = rule
+            gridRow += 1
 
         Next
+        fg.Rows = fg.FixedRows + gridRow
 
         ' With zero rules, no cell is selected.
         If fg.Rows Then
