@@ -590,6 +590,9 @@ Partial Friend Class PrideTor
                     End If
                 End If
                 Return canWrite
+            Catch ex As PlatformNotSupportedException
+                ' No access-control lists here (not Windows): only the read-only attribute counts.
+                Return True
             Catch ex As Exception
                 PrideTor.Log.WriteMsg(ex)
                 Return False
