@@ -43,7 +43,7 @@ Partial Class frmCatGroups
         '
         Me.optPrivate.Location = New System.Drawing.Point(12, 12)
         Me.optPrivate.Name = "optPrivate"
-        Me.optPrivate.Size = New System.Drawing.Size(150, 22)
+        Me.optPrivate.Size = New System.Drawing.Size(112, 22)
         Me.optPrivate.TabIndex = 0
         Me.optPrivate.TabStop = True
         Me.optPrivate.Text = "&Private groups"
@@ -51,9 +51,9 @@ Partial Class frmCatGroups
         '
         'optPublic
         '
-        Me.optPublic.Location = New System.Drawing.Point(168, 12)
+        Me.optPublic.Location = New System.Drawing.Point(128, 12)
         Me.optPublic.Name = "optPublic"
-        Me.optPublic.Size = New System.Drawing.Size(150, 22)
+        Me.optPublic.Size = New System.Drawing.Size(114, 22)
         Me.optPublic.TabIndex = 1
         Me.optPublic.Text = "P&ublic groups"
         Me.optPublic.UseVisualStyleBackColor = True

@@ -13,7 +13,6 @@ Friend Class frmCatGroups
 
     Private _FrmSize As New PrideTor.FormSize(Me)
     Private _owner As IWin32Window = Nothing
-    Private _isLoaded As Boolean = False
     Private _ignoreEvent As Boolean = False
 
     Private _PrivateGroups As CategoryGroups = Nothing
@@ -396,28 +395,6 @@ Friend Class frmCatGroups
             ' cmdOK has DialogResult OK; None keeps the dialog open after a failed save.
             DialogResult = DialogResult.None
         End Try
-    End Sub
-
-#End Region
-
-#Region " Public Properties "
-
-    Friend ReadOnly Property IsLoaded() As Boolean
-        Get
-            Return _isLoaded
-        End Get
-    End Property
-
-#End Region
-
-#Region " Form EventHandler "
-
-    Private Sub Dialog_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        _isLoaded = False
-    End Sub
-
-    Private Sub Dialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        _isLoaded = True
     End Sub
 
 #End Region

@@ -12,7 +12,6 @@ Friend Class frmOption
 #Region " Declarations "
 
     Private _owner As IWin32Window = Nothing
-    Private _isLoaded As Boolean = False
     Private _ignoreEvent As Boolean = False
     Private _RestartSync As Boolean = False
 
@@ -363,28 +362,6 @@ Friend Class frmOption
             PrideTor.Log.WriteMsg(ex)
             MsgBox(ex.Message, MsgBoxStyle.Information)
         End Try
-    End Sub
-
-#End Region
-
-#Region " Public Properties "
-
-    Friend ReadOnly Property IsLoaded() As Boolean
-        Get
-            Return _isLoaded
-        End Get
-    End Property
-
-#End Region
-
-#Region " Form EventHandler "
-
-    Private Sub Dialog_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        _isLoaded = False
-    End Sub
-
-    Private Sub Dialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        _isLoaded = True
     End Sub
 
 #End Region

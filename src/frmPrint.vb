@@ -10,7 +10,6 @@ Friend Class frmPrint
     Implements PrideTor.IControlResource
 
     Private _owner As System.Windows.Forms.IWin32Window = Nothing
-    Private _isLoaded As Boolean = False
     Private _Main As frmMain = Nothing
     Private _Title As String = ""
 
@@ -231,20 +230,6 @@ Friend Class frmPrint
             PrideTor.Log.WriteMsg(ex)
             MsgBox(ex.Message, MsgBoxStyle.Information)
         End Try
-    End Sub
-
-    Friend ReadOnly Property IsLoaded() As Boolean
-        Get
-            Return _isLoaded
-        End Get
-    End Property
-
-    Private Sub Dialog_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        _isLoaded = False
-    End Sub
-
-    Private Sub Dialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        _isLoaded = True
     End Sub
 
     ReadOnly Property Formular() As System.Windows.Forms.Form Implements PrideTor.IControlResource.Formular
