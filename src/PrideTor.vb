@@ -695,7 +695,9 @@ Partial Friend Class PrideTor
                 Changed = True
                 Return True
             Else
-                _Coll.Add(value)
+                ' An empty list takes the value with its key; a value already there stays once.
+                If _Coll.Contains(value) Then Return False
+                _Coll.Add(value, value)
                 Changed = True
                 Return True
             End If

@@ -281,7 +281,9 @@ Friend Class PrideTorLicenseForm
         ' Lowercased so that the chosen name is compared without regard to case.
         Dim LicFileName As String = License.LicenseFileName.ToLower
         Dim ResetTrialFileName As String = License.ResetTrialFileName.ToLower
-        OpenFile.Filter = String.Format(GetResource(2016), LicFileName, ResetTrialFileName)
+        ' The filter keeps the names as written: on a case-sensitive file system the
+        ' lowercased names would hide the files.
+        OpenFile.Filter = String.Format(GetResource(2016), License.LicenseFileName, License.ResetTrialFileName)
         OpenFile.FileName = ""
         OpenFile.Multiselect = False
         OpenFile.Title = GetResource(2017)

@@ -736,7 +736,7 @@ Friend Class Settings
         ' Professional (2). No matching flag also gives 0.
         If PrideTorLicense.License.IsDemoExpiredOrLocked Then
             Return 0 'msoFalse
-        ElseIf PrideTorLicense.License.IsDemo Then
+        ElseIf PrideTorLicense.License.IsDemo(True) Then
             Return 1 'vbMsoTrialState
         ElseIf PrideTorLicense.License.IsEnterprise Then
             Return 3 'PrideTorLicense.Edition.License.Enterprise

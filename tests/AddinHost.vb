@@ -59,9 +59,16 @@ Friend Class AddinHost
         Quit()
     End Sub
 
-    ''' <summary>A small mailbox: Inbox with three mails, a Calendar holding the master list of three categories.</summary>
+    Private Shared _ListTimes As Integer
+
+    ''' <summary>
+    ''' A small mailbox: Inbox with three mails, a Calendar holding the master list of three categories.
+    ''' Each mailbox's list message gets its own modification time, because the add-in keeps the list
+    ''' it read last for as long as the process runs and knows it again by that time.
+    ''' </summary>
     Friend Shared ReadOnly Property SampleMailbox As String
         Get
+            _ListTimes += 1
             Return "<?xml version=""1.0"" encoding=""utf-8""?>
 <mailbox version=""16.0.0.0"" language=""1033"" userName=""Test User"" userAddress=""test.user@example.test"">
   <store id=""00000000AA01"" name=""Mailbox - Test"" kind=""PrimaryExchangeMailbox"" default=""true"">
@@ -72,7 +79,7 @@ Friend Class AddinHost
         <item type=""MailItem"" id=""00000000AA12"" messageClass=""IPM.Note"" subject=""Third"" senderEmail=""c@example.test"" created=""2024-01-03T10:00:00"" modified=""2024-01-03T10:00:00"" received=""2024-01-03T10:00:00"" />
       </folder>
       <folder id=""00000000AA04"" name=""Calendar"" defaultFolder=""olFolderCalendar"" itemType=""olAppointmentItem"">
-        <item type=""StorageItem"" id=""00000000AA20"" hidden=""true"" messageClass=""IPM.Configuration.CategoryList"" subject=""IPM.Configuration.CategoryList"" created=""2024-01-01T08:00:00"" modified=""2024-01-01T08:00:00"" received=""2024-01-01T08:00:00"">
+        <item type=""StorageItem"" id=""00000000AA20"" hidden=""true"" messageClass=""IPM.Configuration.CategoryList"" subject=""IPM.Configuration.CategoryList"" created=""2024-01-01T08:00:00"" modified=""{ListTime}"" received=""2024-01-01T08:00:00"">
           <prop tag=""0x7C080102"" type=""text""><![CDATA[<?xml version=""1.0""?>
 <categories default=""Red"" lastSavedSession=""1"" lastSavedTime=""2024-01-01T08:00:00.000"" xmlns=""CategoryList.xsd"">
 <category name=""Red"" color=""0"" keyboardShortcut=""0"" guid=""{11111111-1111-1111-1111-111111111111}"" renameOnFirstUse=""0""/>
@@ -85,7 +92,7 @@ Friend Class AddinHost
       <folder id=""00000000AA06"" name=""Deleted Items"" defaultFolder=""olFolderDeletedItems"" itemType=""olMailItem"" />
     </folder>
   </store>
-</mailbox>"
+</mailbox>".Replace("{ListTime}", New Date(2024, 1, 1, 8, 0, 0).AddMinutes(_ListTimes).ToString("s"))
         End Get
     End Property
 End Class

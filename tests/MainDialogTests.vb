@@ -379,7 +379,6 @@ Public Class MainDialogTests
     Private NotInheritable Class Session
         Implements IDisposable
 
-        Private Shared _Runs As Integer
         Friend ReadOnly Host As AddinHost
         Friend ReadOnly Dialogs As New DialogAnswers()
         Friend Window As Form
@@ -389,9 +388,6 @@ Public Class MainDialogTests
             xml = xml.Replace("    <folder id=""00000000AA02""", "    <rule name=""Blue to Red"" order=""1"" enabled=""true""><condition kind=""category"" values=""Blue"" /><action kind=""assignToCategory"" values=""Red"" /></rule>" & vbLf & "    <folder id=""00000000AA02""")
             xml = xml.Replace("      </folder>" & vbLf & "      <folder id=""00000000AA04""", "        <folder id=""00000000AA07"" name=""Projects"" itemType=""olMailItem""><item type=""MailItem"" id=""00000000AA13"" messageClass=""IPM.Note"" subject=""Plan"" categories=""Green"" created=""2024-01-04T10:00:00"" modified=""2024-01-04T10:00:00"" received=""2024-01-04T10:00:00"" /></folder>" & vbLf & "      </folder>" & vbLf & "      <folder id=""00000000AA04""")
             xml = xml.Replace("</categories>", extraMasterlist & "</categories>")
-            ' The add-in keeps the last master list read while its message's modification time is
-            ' the same (a Shared cache), so each run's list message gets a time of its own.
-            xml = xml.Replace("subject=""IPM.Configuration.CategoryList"" created=""2024-01-01T08:00:00"" modified=""2024-01-01T08:00:00""", "subject=""IPM.Configuration.CategoryList"" created=""2024-01-01T08:00:00"" modified=""" & New DateTime(2020, 1, 1).AddMinutes(Threading.Interlocked.Increment(_Runs)).ToString("yyyy-MM-dd'T'HH:mm:ss") & """")
             Host = New AddinHost(xml)
             Dim ribbon As RibbonUI = Host.Outlook.LoadRibbon(Host.AddIn, "Microsoft.Outlook.Explorer", Host.RibbonXml)
             CType(Host.AddIn, Connect).OnLoad(ribbon)

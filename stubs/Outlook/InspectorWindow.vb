@@ -203,7 +203,7 @@ Namespace Microsoft.Office.Interop.Outlook
                             _Updating = True
                             Dim box As TextBox = Nothing
                             If _Fields.TryGetValue(name, box) AndAlso Not box.Focused Then box.Text = ValueOf(name)
-                            If name = "Body" AndAlso Not _Body.Focused Then _Body.Text = _Item.Body
+                            If name = "Body" AndAlso _Body.Text <> _Item.Body Then _Body.Text = _Item.Body
                             _Updating = False
                         End Sub)
         End Sub
