@@ -62,6 +62,17 @@ Friend Class AddinHost
     Private Shared _ListTimes As Integer
 
     ''' <summary>
+    ''' The trial's reminder opens once a day before the first gated job (a modal form); the tests take it
+    ''' as seen today, so their dialogs are the jobs' own. The trial itself stays in force.
+    ''' </summary>
+    Shared Sub New()
+        Dim reminder As New CategoryManager.PrideTor.Misc.DailyCheck("LicenseReminder")
+        reminder.CheckedToday = True
+        ' CommonData, as the installer leaves it.
+        Directory.CreateDirectory(CategoryManager.PrideTor.Folder.GetFolderCommonAppData())
+    End Sub
+
+    ''' <summary>
     ''' A small mailbox: Inbox with three mails, a Calendar holding the master list of three categories.
     ''' Each mailbox's list message gets its own modification time, because the add-in keeps the list
     ''' it read last for as long as the process runs and knows it again by that time.

@@ -336,12 +336,6 @@ Public Class LicenseTests
         Assert.Equal(0, host.Outlook.Inspectors.Count)
     End Sub
 
-    ''' <summary>What a message box shows (Mono's message box keeps it in a field), else the title.</summary>
-    Private Shared Function DialogText(f As Form) As String
-        Dim field = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Return If(field Is Nothing, f.Text, CStr(field.GetValue(f)))
-    End Function
-
     ''' <summary>
     ''' Goes to the file's folder in the file dialog, notes whether the dialog lists the file (its
     ''' filter lets it through), then picks it and presses Open. True when it was listed.
@@ -364,67 +358,6 @@ Public Class LicenseTests
         open.PerformClick()
         Return listed
     End Function
-
-    ''' <summary>
-    ''' Runs a call that opens modal dialogs; a timer running inside their message loop hands each new
-    ''' top dialog to the next handler (a dialog shown again after one above it closed counts again).
-    ''' Dialogs left over after the handlers, or after 30 s, are closed and fail the test.
-    ''' </summary>
-    Private Shared Sub WithDialogs(action As System.Action, ParamArray handlers() As System.Action(Of Form))
-        Dim before = WinApp.OpenForms.Cast(Of Form).ToList()
-        Dim last As Form = Nothing, index As Integer = 0
-        Dim extra As New List(Of String)
-        Dim deadline As Date = Now.AddSeconds(30)
-        Dim t As New Timer With {.Interval = 150}
-        AddHandler t.Tick, Sub()
-                               Dim top = WinApp.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso Not before.Contains(f))
-                               If top Is Nothing OrElse top Is last Then
-                                   If top IsNot Nothing AndAlso Now > deadline Then top.Close()
-                                   Return
-                               End If
-                               last = top
-                               If index >= handlers.Length Then
-                                   extra.Add(top.GetType().Name & ": " & DialogText(top))
-                                   top.Close()
-                                   Return
-                               End If
-                               Dim h = handlers(index)
-                               index += 1
-                               top.BeginInvoke(Sub() h(top))
-                           End Sub
-        t.Start()
-        Try
-            action()
-        Finally
-            t.Stop()
-            t.Dispose()
-        End Try
-        Assert.Empty(extra)
-        Assert.Equal(handlers.Length, index)
-    End Sub
-
-    Private Class RibbonButton
-        Implements Microsoft.Office.Core.IRibbonControl
-        Private ReadOnly _Id As String
-        Friend Sub New(id As String)
-            _Id = id
-        End Sub
-        Public ReadOnly Property Id As String Implements Microsoft.Office.Core.IRibbonControl.Id
-            Get
-                Return _Id
-            End Get
-        End Property
-        Public ReadOnly Property Context As Object Implements Microsoft.Office.Core.IRibbonControl.Context
-            Get
-                Return Nothing
-            End Get
-        End Property
-        Public ReadOnly Property Tag As String Implements Microsoft.Office.Core.IRibbonControl.Tag
-            Get
-                Return ""
-            End Get
-        End Property
-    End Class
 
     ''' <summary>Moves the recorded first start (the registry value the licence reads) and restores it at the end.</summary>
     Private Class FirstStart

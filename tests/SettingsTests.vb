@@ -360,14 +360,6 @@ Public Class SettingsTests
         Return Enumerable.Range(1, list.Count).Select(Function(i) list(i).Name).ToArray()
     End Function
 
-    Private Shared Sub Pump(ms As Integer)
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        Do
-            WinApp.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop While sw.ElapsedMilliseconds < ms
-    End Sub
-
     Private Shared Function IniText(host As AddinHost) As String
         Return File.ReadAllText(Path.Combine(host.UserData, "settings.ini"))
     End Function
@@ -380,29 +372,6 @@ Public Class SettingsTests
         Public Sub Dispose() Implements IDisposable.Dispose
             If _Saved Is Nothing Then File.Delete(_File) Else File.WriteAllBytes(_File, _Saved)
         End Sub
-    End Class
-
-    Private Class RibbonButton
-        Implements Microsoft.Office.Core.IRibbonControl
-        Private ReadOnly _Id As String
-        Friend Sub New(id As String)
-            _Id = id
-        End Sub
-        Public ReadOnly Property Id As String Implements Microsoft.Office.Core.IRibbonControl.Id
-            Get
-                Return _Id
-            End Get
-        End Property
-        Public ReadOnly Property Context As Object Implements Microsoft.Office.Core.IRibbonControl.Context
-            Get
-                Return Nothing
-            End Get
-        End Property
-        Public ReadOnly Property Tag As String Implements Microsoft.Office.Core.IRibbonControl.Tag
-            Get
-                Return ""
-            End Get
-        End Property
     End Class
 
 #End Region

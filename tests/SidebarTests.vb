@@ -625,44 +625,11 @@ Public Class SidebarTests
             If b IsNot Nothing Then b.PerformClick() Else dialog.Close()
         End Sub
 
-        ''' <summary>
-        ''' The caption, the controls' texts and (for a message box, which draws its text) the form's
-        ''' own string fields.
-        ''' </summary>
-        Private Shared Function TextOf(f As Form) As String
-            Dim parts As New List(Of String) From {f.Text}
-            parts.AddRange(AllControls(f).Select(Function(c) c.Text))
-            For Each fi As FieldInfo In f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-                If fi.FieldType Is GetType(String) AndAlso fi.DeclaringType IsNot GetType(Control) Then parts.Add(CStr(fi.GetValue(f)))
-            Next
-            Return String.Join(vbLf, parts.Where(Function(p) Not String.IsNullOrEmpty(p)))
-        End Function
-
         Public Sub Dispose() Implements IDisposable.Dispose
             _Timer.Stop()
             _Timer.Dispose()
         End Sub
     End Class
-
-    Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
-        Dim result As New List(Of Control)
-        For Each c As Control In parent.Controls
-            result.Add(c)
-            result.AddRange(AllControls(c))
-        Next
-        Return result
-    End Function
-
-    ''' <summary>
-    ''' Lets the windows handle their pending messages and BeginInvoke calls.
-    ''' </summary>
-    Private Shared Sub Pump(Optional ms As Integer = 200)
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        Do
-            WinApp.DoEvents()
-            Threading.Thread.Sleep(5)
-        Loop While sw.ElapsedMilliseconds < ms
-    End Sub
 
     ''' <summary>
     ''' A key pressed on a control (its KeyDown as Windows Forms raises it).

@@ -266,6 +266,9 @@ Public Class SyncTests
 
     ''' <summary>What DisplaySettings does after frmDirectory chose the folder: switch, read the settings again, start sync.</summary>
     Private Shared Sub Join(root As SharedRoot)
+        ' The settings read begun at start-up must have landed first, or its result (without a root
+        ' folder) replaces the switched one on a later tick.
+        Assert.True(WaitFor(Function() Not SyncHelper.Data.Reader.AsyncMethod.IsRunning))
         WaitTicks(1)
         ThisApp.Application.SyncHelper.switchDb(ThisApp.Settings, root.Folder, True)
         ThisApp.Settings.Read(False)
@@ -311,72 +314,6 @@ Public Class SyncTests
         Loop
         Return True
     End Function
-
-    ''' <summary>What a message box shows (Mono's message box keeps it in a field), else the title.</summary>
-    Private Shared Function DialogText(f As Form) As String
-        Dim field = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Return If(field Is Nothing, f.Text, CStr(field.GetValue(f)))
-    End Function
-
-    ''' <summary>
-    ''' Runs a call that opens modal dialogs; a timer inside their message loop hands each new top
-    ''' dialog to the next handler. Dialogs left over, or open after 30 s, are closed and fail the test.
-    ''' </summary>
-    Private Shared Sub WithDialogs(action As System.Action, ParamArray handlers() As System.Action(Of Form))
-        Dim before = WinApp.OpenForms.Cast(Of Form).ToList()
-        Dim last As Form = Nothing, index As Integer = 0
-        Dim extra As New List(Of String)
-        Dim deadline As Date = Now.AddSeconds(30)
-        Dim t As New Timer With {.Interval = 150}
-        AddHandler t.Tick, Sub()
-                               Dim top = WinApp.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso Not before.Contains(f))
-                               If top Is Nothing OrElse top Is last Then
-                                   If top IsNot Nothing AndAlso Now > deadline Then top.Close()
-                                   Return
-                               End If
-                               last = top
-                               If index >= handlers.Length Then
-                                   extra.Add(top.GetType().Name & ": " & DialogText(top))
-                                   top.Close()
-                                   Return
-                               End If
-                               Dim h = handlers(index)
-                               index += 1
-                               top.BeginInvoke(Sub() h(top))
-                           End Sub
-        t.Start()
-        Try
-            action()
-        Finally
-            t.Stop()
-            t.Dispose()
-        End Try
-        Assert.Empty(extra)
-        Assert.Equal(handlers.Length, index)
-    End Sub
-
-    Private Class RibbonButton
-        Implements IRibbonControl
-        Private ReadOnly _Id As String
-        Friend Sub New(id As String)
-            _Id = id
-        End Sub
-        Public ReadOnly Property Id As String Implements IRibbonControl.Id
-            Get
-                Return _Id
-            End Get
-        End Property
-        Public ReadOnly Property Context As Object Implements IRibbonControl.Context
-            Get
-                Return Nothing
-            End Get
-        End Property
-        Public ReadOnly Property Tag As String Implements IRibbonControl.Tag
-            Get
-                Return ""
-            End Get
-        End Property
-    End Class
 
     ''' <summary>
     ''' A temporary shared root folder; CommonData settings.ini is saved first and restored at the end.
