@@ -17,6 +17,8 @@ Partial Friend Class ThisApp
    ''' The windows (explorer and inspector) that carry a category task pane.
    ''' </summary>
    Friend Interface IQCWindow
+      ReadOnly Property TaskPane() As Office.CustomTaskPane
+      ReadOnly Property QcCtrl() As QCCtrl
    End Interface
 
 End Class

@@ -393,23 +393,13 @@ Friend Module QcGlobal
     End Function
 
     Private Function GetQc(ByVal Window As PrideTor.IOutlookWindow) As QCCtrl
-        If TypeOf Window Is ThisApp.Explorer Then
-            Return DirectCast(Window, ThisApp.Explorer).QcCtrl
-        ElseIf TypeOf Window Is ThisApp.Inspector Then
-            Return DirectCast(Window, ThisApp.Inspector).QcCtrl
-        Else
-            Return Nothing
-        End If
+        Dim w As ThisApp.IQCWindow = TryCast(Window, ThisApp.IQCWindow)
+        Return If(w Is Nothing, Nothing, w.QcCtrl)
     End Function
 
     Private Function GetTaskPane(ByVal Window As PrideTor.IOutlookWindow) As Office.CustomTaskPane
-        If TypeOf Window Is ThisApp.Explorer Then
-            Return DirectCast(Window, ThisApp.Explorer).TaskPane
-        ElseIf TypeOf Window Is ThisApp.Inspector Then
-            Return DirectCast(Window, ThisApp.Inspector).TaskPane
-        Else
-            Return Nothing
-        End If
+        Dim w As ThisApp.IQCWindow = TryCast(Window, ThisApp.IQCWindow)
+        Return If(w Is Nothing, Nothing, w.TaskPane)
     End Function
 
 #End Region

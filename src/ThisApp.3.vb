@@ -69,13 +69,13 @@ Partial Friend Class ThisApp
             End Try
         End Sub
 
-        Friend ReadOnly Property TaskPane() As Office.CustomTaskPane
+        Friend ReadOnly Property TaskPane() As Office.CustomTaskPane Implements IQCWindow.TaskPane
             Get
                 Return _TaskPane
             End Get
         End Property
 
-        Friend ReadOnly Property QcCtrl() As QCCtrl
+        Friend ReadOnly Property QcCtrl() As QCCtrl Implements IQCWindow.QcCtrl
             Get
                 Return _QCCtrl
             End Get
@@ -453,13 +453,13 @@ Partial Friend Class ThisApp
         End Function
 
 #Region "TaskPane-Stuff"
-        Friend ReadOnly Property TaskPane() As Office.CustomTaskPane
+        Friend ReadOnly Property TaskPane() As Office.CustomTaskPane Implements IQCWindow.TaskPane
             Get
                 Return _TaskPane
             End Get
         End Property
 
-        Friend ReadOnly Property QcCtrl() As QCCtrl
+        Friend ReadOnly Property QcCtrl() As QCCtrl Implements IQCWindow.QcCtrl
             Get
                 Return _QCCtrl
             End Get
