@@ -590,7 +590,7 @@ Partial Friend Class PrideTor
                     End If
                 End If
                 Return canWrite
-            Catch ex As PlatformNotSupportedException
+            Catch ex As Exception When TypeOf ex Is PlatformNotSupportedException OrElse TypeOf ex Is NotImplementedException
                 ' No access-control lists here (not Windows): only the read-only attribute counts.
                 Return True
             Catch ex As Exception

@@ -21,6 +21,8 @@ Public Class SettingsTests
                 hitlist.Append(New CategoryListItem With {.Name = name})
             Next
             Assert.False(ThisApp.Application.IsAutoCategorizeTurnedOn)
+            ' An existing CommonData settings.ini is writable here, so the dialog saves into it too.
+            ThisApp.Settings.Write(False, True, False)
             Modal(Sub() Click(host, "Settings"),
                   Sub(f As Form)
                       Dim o = DirectCast(f, frmOption)
@@ -31,6 +33,7 @@ Public Class SettingsTests
                       o.udDelayAutoCategorize.Value = 1500
                       o.txtCSVDelimiter.Text = "|"
                       o.cboForceMail.SelectedIndex = 2
+                      o.udChunkSize.Value = 50
                       o.cmdOK.PerformClick()
                   End Sub)
             Dim ini As String = IniText(host)
@@ -39,6 +42,7 @@ Public Class SettingsTests
             Assert.Contains("DelayAutoCategorize=1500", ini)
             Assert.Contains("CSVDelimiter=|", ini)
             Assert.Contains("ForceCategoryForMailItem=2", ini)
+            Assert.Contains("ChunkSize=50", File.ReadAllText(PrideTor.Folder.GetFolderCommonAppData() & "settings.ini"))
             Assert.Equal({"Blue", "Green"}, Names(ThisApp.Application.PrivateGroups.Hitlist.CategoryList))
             Assert.True(ThisApp.Application.IsAutoCategorizeTurnedOn)
 
