@@ -346,14 +346,7 @@ Public Class GroupsTests
         End Sub
 
         Friend Sub ClickRibbon(label As String)
-            Dim b As Button = AllControls(Window).OfType(Of Button)().First(Function(x) x.Text = label)
-            Dim page As Control = b
-            Do Until TypeOf page Is TabPage
-                page = page.Parent
-            Loop
-            CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-            b.PerformClick()
-            Pump()
+            TestUi.ClickRibbon(Window, label)
         End Sub
 
         ''' <summary>
@@ -420,11 +413,7 @@ Public Class GroupsTests
         End Function
 
         Friend Sub SelectItems(ParamArray subjects As String())
-            Dim list As ListView = AllControls(Window).OfType(Of ListView)().First()
-            For Each li As ListViewItem In list.Items
-                li.Selected = subjects.Contains(li.Text)
-            Next
-            Pump()
+            TestUi.SelectItems(Window, subjects)
         End Sub
 
         ''' <summary>
@@ -436,8 +425,7 @@ Public Class GroupsTests
                 If String.Equals(CStr(fg.RowData(r)), name, StringComparison.OrdinalIgnoreCase) Then fg.Row = r
             Next
             fg.Col = 0
-            GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(fg, New Object() {New KeyEventArgs(Keys.Space)})
-            Pump()
+            Press(fg, Keys.Space)
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

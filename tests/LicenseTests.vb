@@ -72,7 +72,7 @@ Public Class LicenseTests
 
             ' Next start: the activation asks the stand-in server, which refuses the licence.
             Using host As New AddinHost()
-                Assert.True(WaitFor(Function() License.GetLicenseInfo().Contains("refused")), License.GetLicenseInfo())
+                Assert.True(WaitFor(Function() License.GetLicenseInfo().Contains("refused"), 20), License.GetLicenseInfo())
                 Assert.Contains("TEST-LIC-1", server.Requests)
                 Assert.False(License.IsStateSet(License.LicenseStateEnum.lsLicensed))
                 Assert.Equal(PrideTorLicense.AccessAllowedEnum.None, License.AccessAllowed)
@@ -274,7 +274,7 @@ Public Class LicenseTests
             Assert.Equal("TEST-RESET-2", License.LicenseID)
 
             Using host As New AddinHost()
-                Assert.True(WaitFor(Function() Not IO.File.Exists(dest)))
+                Assert.True(WaitFor(Function() Not IO.File.Exists(dest), 20))
                 Assert.Contains("TEST-RESET-2", server.Requests)
                 Assert.True(License.IsDemoExpiredOrLocked())
                 Assert.Equal(Today.AddDays(-45), License.AppFirstInstalled.Value)
@@ -298,10 +298,6 @@ Public Class LicenseTests
         Return Path.GetDirectoryName(Path.GetDirectoryName(thisFile))
     End Function
 
-    Private Shared Sub Click(host As AddinHost, id As String)
-        CType(host.AddIn, Connect).MyButtonClick(New RibbonButton(id))
-    End Sub
-
     ''' <summary>A file of this name in a folder of its own.</summary>
     Private Shared Function WriteFile(name As String, content As String) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "cmlic-" & Guid.NewGuid().ToString("N"))
@@ -309,17 +305,6 @@ Public Class LicenseTests
         Dim file As String = Path.Combine(dir, name)
         IO.File.WriteAllText(file, content)
         Return file
-    End Function
-
-    ''' <summary>Pumps messages (the activation timer runs on them) until the condition holds, 20 s at most.</summary>
-    Private Shared Function WaitFor(condition As Func(Of Boolean)) As Boolean
-        Dim deadline As Date = Now.AddSeconds(20)
-        Do Until condition()
-            If Now > deadline Then Return False
-            WinApp.DoEvents()
-            Threading.Thread.Sleep(50)
-        Loop
-        Return True
     End Function
 
     ''' <summary>Checks the mail of the one inspector the job opened, then closes its window without saving.</summary>
@@ -349,10 +334,7 @@ Public Class LicenseTests
         type.SelectedItem = fileType
         name.Text = Path.GetDirectoryName(file)
         open.PerformClick()
-        Dim shown As Date = Now
-        Do While view.Items.Count = 0 AndAlso Now < shown.AddSeconds(3)
-            WinApp.DoEvents()
-        Loop
+        WaitFor(Function() view.Items.Count > 0, 3)
         Dim listed As Boolean = view.Items.Cast(Of ListViewItem)().Any(Function(i) i.Text = Path.GetFileName(file))
         name.Text = file
         open.PerformClick()
@@ -427,7 +409,7 @@ Public Class LicenseTests
                                                         End SyncLock
                                                     End Sub
             _Process.BeginOutputReadLine()
-            Assert.True(WaitFor(Function() Requests.Contains("listening")), "the stand-in activation server did not start")
+            Assert.True(WaitFor(Function() Requests.Contains("listening"), 20), "the stand-in activation server did not start")
 
             If IO.File.Exists(_Settings) Then _Saved = IO.File.ReadAllBytes(_Settings)
             Dim lines = If(_Saved Is Nothing, New List(Of String), IO.File.ReadAllLines(_Settings).Where(Function(l) Not l.StartsWith("ActivationServer=")).ToList())

@@ -398,14 +398,7 @@ Public Class MainDialogTests
 
         ''' <summary>Ribbon "Manage Categories".</summary>
         Friend Sub Open()
-            Dim b As Button = AllControls(Window).OfType(Of Button)().First(Function(x) x.Text = "Manage Categories")
-            Dim page As Control = b
-            Do Until TypeOf page Is TabPage
-                page = page.Parent
-            Loop
-            CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-            b.PerformClick()
-            Pump()
+            ClickRibbon(Window, "Manage Categories")
         End Sub
 
         Friend ReadOnly Property Main As frmMain

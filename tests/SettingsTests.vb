@@ -23,7 +23,7 @@ Public Class SettingsTests
             Assert.False(ThisApp.Application.IsAutoCategorizeTurnedOn)
             ' An existing CommonData settings.ini is writable here, so the dialog saves into it too.
             ThisApp.Settings.Write(False, True, False)
-            Modal(Sub() Click(host, "Settings"),
+            WithDialogs(Sub() Click(host, "Settings"),
                   Sub(f As Form)
                       Dim o = DirectCast(f, frmOption)
                       Assert.Equal(20D, o.udMaxCountHitlist.Value)
@@ -46,7 +46,7 @@ Public Class SettingsTests
             Assert.Equal({"Blue", "Green"}, Names(ThisApp.Application.PrivateGroups.Hitlist.CategoryList))
             Assert.True(ThisApp.Application.IsAutoCategorizeTurnedOn)
 
-            Modal(Sub() Click(host, "Settings"),
+            WithDialogs(Sub() Click(host, "Settings"),
                   Sub(f As Form)
                       Dim o = DirectCast(f, frmOption)
                       o.chkDoAutoCat.Checked = False
@@ -62,7 +62,7 @@ Public Class SettingsTests
         Using kept As New CommonSettingsKept(), host As New AddinHost(Mailbox())
             ThisApp.Settings.Write(True, False, False)
             Dim before As String = IniText(host)
-            Modal(Sub() Click(host, "Settings"),
+            WithDialogs(Sub() Click(host, "Settings"),
                   Sub(f As Form)
                       Dim o = DirectCast(f, frmOption)
                       o.udMaxCountHitlist.Value = 3
@@ -74,7 +74,7 @@ Public Class SettingsTests
             Assert.False(ThisApp.Application.IsAutoCategorizeTurnedOn)
 
             ' Typed numbers: beyond the range they stop at its limit, text that is no number is dropped.
-            Modal(Sub() Click(host, "Settings"),
+            WithDialogs(Sub() Click(host, "Settings"),
                   Sub(f As Form)
                       Dim o = DirectCast(f, frmOption)
                       Type(o.udMaxCountHitlist, "9999")
@@ -93,8 +93,8 @@ Public Class SettingsTests
     Public Sub RulesDialogListsTheRulesThatAssignCategoriesFiltersTogglesAndOkSavesThem()
         Using kept As New CommonSettingsKept(), host As New AddinHost(Mailbox())
             Dim shown As String() = Nothing
-            Modal(Sub() Click(host, "Settings"),
-                  Sub(f As Form) Press(DirectCast(f, frmOption), "tabAutoCat", "cmdAutoCatRules"),
+            WithDialogs(Sub() Click(host, "Settings"),
+                  Sub(f As Form) PressOnTab(DirectCast(f, frmOption), "tabAutoCat", "cmdAutoCatRules"),
                   Sub(f As Form)
                       Dim r = DirectCast(f, frmAutoCatRules)
                       Dim fg = r.fg
@@ -138,8 +138,8 @@ Public Class SettingsTests
         Dim root As String = Path.Combine(Path.GetTempPath(), "cmshared-" & Guid.NewGuid().ToString("N"))
         Try
             Using kept As New CommonSettingsKept(), host As New AddinHost(Mailbox())
-                Modal(Sub() Click(host, "Settings"),
-                      Sub(f As Form) Press(DirectCast(f, frmOption), "tabSync", "cmdSyncRoot"),
+                WithDialogs(Sub() Click(host, "Settings"),
+                      Sub(f As Form) PressOnTab(DirectCast(f, frmOption), "tabSync", "cmdSyncRoot"),
                       Sub(f As Form)
                           Dim d = DirectCast(f, frmDirectory)
                           d.txtCMLPath.Text = root
@@ -287,57 +287,6 @@ Public Class SettingsTests
         Return mail
     End Function
 
-    Private Shared Sub Click(host As AddinHost, id As String)
-        CType(host.AddIn, Connect).MyButtonClick(New RibbonButton(id))
-    End Sub
-
-    ''' <summary>
-    ''' Runs a call that opens modal dialogs; a timer running inside their message loop hands each new
-    ''' top dialog to the next handler. Dialogs left over, or still open after 30 s, are closed and
-    ''' fail the test.
-    ''' </summary>
-    Private Shared Sub Modal(action As System.Action, ParamArray handlers() As System.Action(Of Form))
-        Dim before = WinApp.OpenForms.Cast(Of Form).ToList()
-        Dim last As Form = Nothing, index As Integer = 0
-        Dim extra As New List(Of String)
-        Dim failure As Exception = Nothing
-        Dim deadline As Date = Now.AddSeconds(30)
-        Dim t As New Timer With {.Interval = 150}
-        AddHandler t.Tick, Sub()
-                               Dim top = WinApp.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso Not before.Contains(f))
-                               If top Is Nothing OrElse top Is last Then
-                                   If top IsNot Nothing AndAlso Now > deadline Then top.Close()
-                                   Return
-                               End If
-                               last = top
-                               If index >= handlers.Length OrElse failure IsNot Nothing Then
-                                   extra.Add(top.GetType().Name & ": " & top.Text)
-                                   top.Close()
-                                   Return
-                               End If
-                               Dim h = handlers(index)
-                               index += 1
-                               top.BeginInvoke(Sub()
-                                                   Try
-                                                       h(top)
-                                                   Catch ex As Exception
-                                                       failure = ex
-                                                       top.Close()
-                                                   End Try
-                                               End Sub)
-                           End Sub
-        t.Start()
-        Try
-            action()
-        Finally
-            t.Stop()
-            t.Dispose()
-        End Try
-        If failure IsNot Nothing Then Throw New Exception("in a dialog: " & failure.Message, failure)
-        Assert.Empty(extra)
-        Assert.Equal(handlers.Length, index)
-    End Sub
-
     ''' <summary>Types a number box's text and leaves it, as the user does with Tab.</summary>
     Private Shared Sub Type(ud As NumericUpDown, text As String)
         ud.Text = text
@@ -346,14 +295,10 @@ Public Class SettingsTests
     End Sub
 
     ''' <summary>Opens a tab of the Settings dialog and clicks a button on it.</summary>
-    Private Shared Sub Press(o As frmOption, tab As String, button As String)
+    Private Shared Sub PressOnTab(o As frmOption, tab As String, button As String)
         o.tabOptions.SelectedTab = o.tabOptions.TabPages(tab)
         WinApp.DoEvents()
         DirectCast(o.tabOptions.TabPages(tab).Controls(button), Button).PerformClick()
-    End Sub
-
-    Private Shared Sub Press(c As Control, key As Keys)
-        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {New KeyEventArgs(key)})
     End Sub
 
     Private Shared Function Visible(fg As C1.Win.C1FlexGrid.Classic.C1FlexGridClassic) As String()

@@ -446,25 +446,14 @@ Public Class SidebarTests
         ''' Selects the items of these subjects in the explorer's list, as a click and Ctrl+clicks do.
         ''' </summary>
         Friend Sub SelectItems(ParamArray subjects As String())
-            Dim list As ListView = AllControls(Window).OfType(Of ListView)().First()
-            For Each li As ListViewItem In list.Items
-                li.Selected = subjects.Contains(li.Text)
-            Next
-            Pump()
+            TestUi.SelectItems(Window, subjects)
         End Sub
 
         ''' <summary>
         ''' Clicks a button of the explorer's ribbon by its label.
         ''' </summary>
         Friend Sub ClickRibbon(label As String, Optional win As Form = Nothing)
-            Dim b As Button = AllControls(If(win, Window)).OfType(Of Button)().First(Function(x) x.Text = label)
-            Dim page As Control = b
-            Do Until TypeOf page Is TabPage
-                page = page.Parent
-            Loop
-            CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-            b.PerformClick()
-            Pump()
+            TestUi.ClickRibbon(If(win, Window), label)
         End Sub
 
         Friend Function RowOf(name As String, Optional pane As QCCtrl = Nothing) As Integer
@@ -532,7 +521,7 @@ Public Class SidebarTests
         ''' </summary>
         Friend Function RepurposedCommand(idMso As String) As Boolean
             Dim cancel As Boolean = False
-            CType(_AddIn, Connect).MsoButtonClick(New RibbonControl(idMso, Host.Explorer), cancel)
+            CType(_AddIn, Connect).MsoButtonClick(New RibbonButton(idMso, Host.Explorer), cancel)
             Pump()
             Return cancel
         End Function
@@ -567,31 +556,6 @@ Public Class SidebarTests
                 f.Dispose()
             Next
         End Sub
-    End Class
-
-    Private NotInheritable Class RibbonControl
-        Implements IRibbonControl
-        Private ReadOnly _Id As String
-        Private ReadOnly _Context As Object
-        Friend Sub New(id As String, context As Object)
-            _Id = id
-            _Context = context
-        End Sub
-        Public ReadOnly Property Id As String Implements IRibbonControl.Id
-            Get
-                Return _Id
-            End Get
-        End Property
-        Public ReadOnly Property Context As Object Implements IRibbonControl.Context
-            Get
-                Return _Context
-            End Get
-        End Property
-        Public ReadOnly Property Tag As String Implements IRibbonControl.Tag
-            Get
-                Return ""
-            End Get
-        End Property
     End Class
 
     ''' <summary>
@@ -630,14 +594,6 @@ Public Class SidebarTests
             _Timer.Dispose()
         End Sub
     End Class
-
-    ''' <summary>
-    ''' A key pressed on a control (its KeyDown as Windows Forms raises it).
-    ''' </summary>
-    Private Shared Sub Press(c As Control, key As Keys)
-        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, New Object() {New KeyEventArgs(key)})
-        Pump()
-    End Sub
 
     Private Shared Function IniText(host As AddinHost) As String
         Return File.ReadAllText(Path.Combine(host.UserData, "settings.ini"))

@@ -259,11 +259,6 @@ Public Class SyncTests
         Return text.Substring(Math.Min(from, text.Length))
     End Function
 
-
-    Private Shared Sub Click(host As AddinHost, id As String)
-        CType(host.AddIn, Connect).MyButtonClick(New RibbonButton(id))
-    End Sub
-
     ''' <summary>What DisplaySettings does after frmDirectory chose the folder: switch, read the settings again, start sync.</summary>
     Private Shared Sub Join(root As SharedRoot)
         ' The settings read begun at start-up must have landed first, or its result (without a root
@@ -303,17 +298,6 @@ Public Class SyncTests
         Dim until As Date = Now.AddSeconds(2.2 * n)
         WaitFor(Function() Now > until)
     End Sub
-
-    ''' <summary>Pumps messages (the sync timer runs on them) until the condition holds.</summary>
-    Private Shared Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 40) As Boolean
-        Dim deadline As Date = Now.AddSeconds(seconds)
-        Do Until condition()
-            If Now > deadline Then Return False
-            WinApp.DoEvents()
-            Threading.Thread.Sleep(50)
-        Loop
-        Return True
-    End Function
 
     ''' <summary>
     ''' A temporary shared root folder; CommonData settings.ini is saved first and restored at the end.
