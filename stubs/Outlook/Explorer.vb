@@ -150,13 +150,15 @@ Namespace Microsoft.Office.Interop.Outlook
 
     End Class
 
-    Public Class Explorers
+    ''' <summary>
+    ''' The open windows of one kind (Explorers, Inspectors), 1-based as in Outlook; opened and closed
+    ''' windows may come from other threads.
+    ''' </summary>
+    Public MustInherit Class WindowList(Of T As Class)
         Implements IEnumerable
 
-        Public Event NewExplorer(ByVal Explorer As Explorer)
-
-        Private ReadOnly _App As Application
-        Private ReadOnly _List As New List(Of Explorer)
+        Protected ReadOnly _App As Application
+        Protected ReadOnly _List As New List(Of T)
 
         Friend Sub New(app As Application)
             _App = app
@@ -170,7 +172,7 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(Index As Object) As Explorer
+        Default Public ReadOnly Property Item(Index As Object) As T
             Get
                 SyncLock _List
                     Return _List(CInt(Index) - 1)
@@ -178,23 +180,15 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        ''' <summary>
-        ''' A new explorer on a folder (not shown until Display); raises NewExplorer.
-        ''' </summary>
-        Public Function Add(Folder As Object, Optional DisplayMode As Object = Nothing) As Explorer
-            Dim e As Explorer = Nothing
-            _App.UI(Sub() e = New Explorer(_App, CType(Folder, Folder)))
+        Protected Sub Append(window As T)
             SyncLock _List
-                _List.Add(e)
+                _List.Add(window)
             End SyncLock
-            _App.WindowOpened(e)
-            RaiseEvent NewExplorer(e)
-            Return e
-        End Function
+        End Sub
 
-        Friend Sub Remove(e As Explorer)
+        Friend Sub Remove(window As T)
             SyncLock _List
-                _List.Remove(e)
+                _List.Remove(window)
             End SyncLock
         End Sub
 
@@ -202,6 +196,29 @@ Namespace Microsoft.Office.Interop.Outlook
             SyncLock _List
                 Return _List.ToArray().GetEnumerator()
             End SyncLock
+        End Function
+
+    End Class
+
+    Public Class Explorers
+        Inherits WindowList(Of Explorer)
+
+        Public Event NewExplorer(ByVal Explorer As Explorer)
+
+        Friend Sub New(app As Application)
+            MyBase.New(app)
+        End Sub
+
+        ''' <summary>
+        ''' A new explorer on a folder (not shown until Display); raises NewExplorer.
+        ''' </summary>
+        Public Function Add(Folder As Object, Optional DisplayMode As Object = Nothing) As Explorer
+            Dim e As Explorer = Nothing
+            _App.UI(Sub() e = New Explorer(_App, CType(Folder, Folder)))
+            Append(e)
+            _App.WindowOpened(e)
+            RaiseEvent NewExplorer(e)
+            Return e
         End Function
 
     End Class
@@ -287,32 +304,13 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Inspectors
-        Implements IEnumerable
+        Inherits WindowList(Of Inspector)
 
         Public Event NewInspector(ByVal Inspector As Inspector)
 
-        Private ReadOnly _App As Application
-        Private ReadOnly _List As New List(Of Inspector)
-
         Friend Sub New(app As Application)
-            _App = app
+            MyBase.New(app)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                SyncLock _List
-                    Return _List.Count
-                End SyncLock
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As Inspector
-            Get
-                SyncLock _List
-                    Return _List(CInt(Index) - 1)
-                End SyncLock
-            End Get
-        End Property
 
         ''' <summary>
         ''' Opens an item in a new inspector window.
@@ -337,25 +335,11 @@ Namespace Microsoft.Office.Interop.Outlook
                 ins = New Inspector(_App, item)
                 ' The window exists before NewInspector, so a task pane created there can dock.
                 Dim created As InspectorWindow = ins.Window
-                SyncLock _List
-                    _List.Add(ins)
-                End SyncLock
+                Append(ins)
                 RaiseEvent NewInspector(ins)
             End If
             _App.UI(Sub() ins.Window.ShowWindow(modal))
             Return ins
-        End Function
-
-        Friend Sub Remove(i As Inspector)
-            SyncLock _List
-                _List.Remove(i)
-            End SyncLock
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            SyncLock _List
-                Return _List.ToArray().GetEnumerator()
-            End SyncLock
         End Function
 
     End Class
