@@ -96,15 +96,8 @@ Friend Module QcGlobal
             End If
 
             Pane.DockPosition = DockPos
-            Select Case DockPos
-                Case Office.MsoCTPDockPosition.msoCTPDockPositionLeft, Office.MsoCTPDockPosition.msoCTPDockPositionRight
-                    Pane.Width = Width
-                Case Office.MsoCTPDockPosition.msoCTPDockPositionTop, Office.MsoCTPDockPosition.msoCTPDockPositionBottom
-                    Pane.Height = Height
-                Case Else
-                    Pane.Width = Width
-                    Pane.Height = Height
-            End Select
+            If WidthCounts(DockPos) Then Pane.Width = Width
+            If HeightCounts(DockPos) Then Pane.Height = Height
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
         End Try
@@ -121,15 +114,8 @@ Friend Module QcGlobal
 
             Dim s As Settings = ThisApp.Settings
             Dim DockPos As Office.MsoCTPDockPosition = Pane.DockPosition
-            Dim SaveWidth As Boolean = True
-            Dim SaveHeight As Boolean = True
-
-            Select Case DockPos
-                Case Office.MsoCTPDockPosition.msoCTPDockPositionLeft, Office.MsoCTPDockPosition.msoCTPDockPositionRight
-                    SaveHeight = False
-                Case Office.MsoCTPDockPosition.msoCTPDockPositionTop, Office.MsoCTPDockPosition.msoCTPDockPositionBottom
-                    SaveWidth = False
-            End Select
+            Dim SaveWidth As Boolean = WidthCounts(DockPos)
+            Dim SaveHeight As Boolean = HeightCounts(DockPos)
 
             If IsInspector Then
                 s.QcDockPosInspector = DockPos
@@ -144,6 +130,16 @@ Friend Module QcGlobal
             PrideTor.Log.WriteMsg(ex)
         End Try
     End Sub
+
+    ''' <summary>A pane docked at the top or bottom has no width of its own.</summary>
+    Private Function WidthCounts(ByVal DockPos As Office.MsoCTPDockPosition) As Boolean
+        Return DockPos <> Office.MsoCTPDockPosition.msoCTPDockPositionTop AndAlso DockPos <> Office.MsoCTPDockPosition.msoCTPDockPositionBottom
+    End Function
+
+    ''' <summary>A pane docked left or right has no height of its own.</summary>
+    Private Function HeightCounts(ByVal DockPos As Office.MsoCTPDockPosition) As Boolean
+        Return DockPos <> Office.MsoCTPDockPosition.msoCTPDockPositionLeft AndAlso DockPos <> Office.MsoCTPDockPosition.msoCTPDockPositionRight
+    End Function
 
 #End Region
 

@@ -550,7 +550,6 @@ Partial Friend Class frmMain
     Private Sub DeleteCategories(ByVal FromMasterlist As Boolean)
         Dim Selected As New SelectedCategories(fgCat)
         Dim Cat As Category
-        Dim IsLocked As Boolean
         Dim DeleteFromItems As Boolean = True
         Dim Response As MsgBoxResult
 
@@ -563,30 +562,20 @@ Partial Friend Class frmMain
             Exit Sub
         End If
 
-        Try
-            IsLocked = _Categories.LockEdit(True)
-            Me.Cursor = Cursors.WaitCursor
-            _BatchModeRuns = True
-            _Actions.BatchMode = True
-            For i As Integer = 1 To Selected.Count
-                Cat = Selected(i)
-                If Cat IsNot Nothing AndAlso Cat.Key <> Categories.DEFAULT_CATEGORY_KEY Then
-                    If Not FromMasterlist Then
-                        Cat.DeleteFromMember()
-                    ElseIf DeleteFromItems Then
-                        _Categories.Delete(Cat.Key)
-                    Else
-                        Cat.InMasterlist = False
-                    End If
-                End If
-            Next
-        Finally
-            _Actions.BatchMode = False
-            _BatchModeRuns = False
-            If IsLocked Then IsLocked = _Categories.UnlockEdit
-            Me.Cursor = Cursors.Default
-        End Try
-        DisplayMasterlist(True)
+        RunAsOneUndoStep(Sub()
+                             For i As Integer = 1 To Selected.Count
+                                 Cat = Selected(i)
+                                 If Cat IsNot Nothing AndAlso Cat.Key <> Categories.DEFAULT_CATEGORY_KEY Then
+                                     If Not FromMasterlist Then
+                                         Cat.DeleteFromMember()
+                                     ElseIf DeleteFromItems Then
+                                         _Categories.Delete(Cat.Key)
+                                     Else
+                                         Cat.InMasterlist = False
+                                     End If
+                                 End If
+                             Next
+                         End Sub)
     End Sub
 
     ''' <summary>
@@ -595,25 +584,34 @@ Partial Friend Class frmMain
     ''' categories. One undo step.
     ''' </summary>
     Private Sub EditOutlookItemsCategories(ByVal Move As Boolean)
-        Dim IsLocked As Boolean
-
         If _DragItem Is Nothing OrElse _DragItem.OutlookItems Is Nothing OrElse _DragItem.Category Is Nothing Then Exit Sub
+        RunAsOneUndoStep(Sub()
+                             For Each Item As OutlookItem In _DragItem.OutlookItems
+                                 If _DragItem.DeleteAll Then
+                                     For i As Integer = Item.CategoriesCount To 1 Step -1
+                                         Item.CategoriesRemove(i)
+                                     Next
+                                 ElseIf Move Then
+                                     Item.MoveToCategory(_DragItem.Category)
+                                 Else
+                                     Item.CategoriesAdd(_DragItem.Category)
+                                 End If
+                             Next
+                         End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Runs a change under the edit lock as one undo step, with the wait cursor and the grid's
+    ''' category and member events paused; the master list is shown again afterwards.
+    ''' </summary>
+    Private Sub RunAsOneUndoStep(ByVal change As System.Action)
+        Dim IsLocked As Boolean
         Try
             IsLocked = _Categories.LockEdit(True)
             Me.Cursor = Cursors.WaitCursor
             _BatchModeRuns = True
             _Actions.BatchMode = True
-            For Each Item As OutlookItem In _DragItem.OutlookItems
-                If _DragItem.DeleteAll Then
-                    For i As Integer = Item.CategoriesCount To 1 Step -1
-                        Item.CategoriesRemove(i)
-                    Next
-                ElseIf Move Then
-                    Item.MoveToCategory(_DragItem.Category)
-                Else
-                    Item.CategoriesAdd(_DragItem.Category)
-                End If
-            Next
+            change()
         Finally
             _Actions.BatchMode = False
             _BatchModeRuns = False
