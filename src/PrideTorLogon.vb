@@ -126,16 +126,10 @@ Friend Class PrideTorLogon
         Private Sub Execute(ByVal Data As MethodData)
             Dim file As PrideTor.FileLocker = Nothing
             Try
-                Dim rnd As New Random
-                For i As Integer = 1 To 10
-                    Try
-                        file = New PrideTor.FileLocker(Data.Fullname)
-                        Exit For
-                    Catch ex As IO.IOException
-                        If i = 10 Then Throw
-                        Thread.Sleep(rnd.Next(200, 1000))
-                    End Try
-                Next
+                Dim task As New SyncWorker.LockTask(Data.Fullname)
+                Dim repeater As New PrideTorTask.Repeater
+                repeater.RunTask(10, task, , , 200, 1000)
+                file = task.Locker
 
                 Dim limit As Date = Now.AddMinutes(-LOGON_EXPIRES_MIN)
                 Dim others As New Dictionary(Of String, Date)(StringComparer.OrdinalIgnoreCase)

@@ -224,7 +224,10 @@ Friend Class SyncWorker
     Return task.Locker
   End Function
 
-  Private Class LockTask : Implements PrideTorTask.IRepeaterCallback
+  ''' <summary>
+  ''' Opens a file exclusively, for PrideTorTask.Repeater to try again while another client holds it.
+  ''' </summary>
+  Friend Class LockTask : Implements PrideTorTask.IRepeaterCallback
     Private _Fullname As String
     Friend Locker As PrideTor.FileLocker
 
@@ -341,19 +344,20 @@ Friend Class SyncWorker
   Private Shared Sub MergeCategory(ByVal cats As XmlElement, ByVal groups As XmlElement, ByVal node As XmlElement)
     Dim name As String = node.GetAttribute(KEY_NAME)
     Dim existing As XmlElement = FindByName(cats, NODE_NAME, name)
+    Dim action As String = node.GetAttribute(KEY_ACTION).ToLower
 
     If name.Length = 0 Then
       Return
     End If
 
-    Select Case node.GetAttribute(KEY_ACTION).ToLower
+    Select Case action
       Case ActionAdd, ActionEdit
         If existing Is Nothing Then
           existing = cats.OwnerDocument.CreateElement(NODE_NAME)
           existing.SetAttribute(KEY_NAME, name)
           existing.SetAttribute(KEY_COLOR, node.GetAttribute(KEY_COLOR))
           cats.AppendChild(existing)
-        ElseIf node.GetAttribute(KEY_ACTION).ToLower = ActionEdit Then
+        ElseIf action = ActionEdit Then
           existing.SetAttribute(KEY_NAME, name)
           existing.SetAttribute(KEY_COLOR, node.GetAttribute(KEY_COLOR))
         End If
