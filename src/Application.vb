@@ -206,7 +206,8 @@ Friend Class Application
       If rdosToUndo IsNot Nothing Then
         _UndoRedoRuns = True
 
-        For index As Integer = 1 To rdosToUndo.Count
+        ' A step is undone from its last action to its first.
+        For index As Integer = rdosToUndo.Count To 1 Step -1
           action = rdosToUndo(index)
           cat = action.Category
           Select Case action.Type

@@ -715,8 +715,8 @@ Partial Public Class QCCtrl
             lst.Clear()
 
             If dl IsNot Nothing Then
-                ' The stored list is read from its last entry to its first.
-                For i = dl.Count To 1 Step -1
+                ' The stored list holds the newest search first.
+                For i = 1 To dl.Count
                     lst.Add(dl.Item(i))
                 Next
             End If

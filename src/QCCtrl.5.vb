@@ -284,7 +284,7 @@ Partial Public Class QCCtrl
         Try
             Dim row As Integer = fg.Row
             ' Header rows below FixedRows are ignored. Only a data row's category name is copied.
-            If row >= fg.FixedRows Then QcGlobal.Clipboard.CopyCategory(fg.TextMatrix(row, _ColName))
+            If row >= fg.FixedRows Then QcGlobal.Clipboard.CopyCategory(CStr(fg.RowData(row)))
         Catch ex As Exception
         End Try
     End Sub

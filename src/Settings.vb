@@ -1287,11 +1287,10 @@ Friend Class Settings
     End Sub
 
     Friend Sub WriteCategorySearchFile()
-        ' The search list is cut to MaxCountCategoryFilter by repeatedly removing position 1, so
-        ' entries drop from the front. Example: 18 entries with a maximum of 15 removes the first
-        ' 3 before saving.
+        ' The search list is cut to MaxCountCategoryFilter by removing its last, oldest entries.
+        ' Example: 18 entries with a maximum of 15 removes the last 3 before saving.
         While _CategorySearchList.Count > _MaxCountCategoryFilter
-            _CategorySearchList.Remove(1)
+            _CategorySearchList.Remove(_CategorySearchList.Count)
         End While
         Dim fn, folder As String
         folder = PrideTor.Folder.GetFolderUserAppData()

@@ -47,7 +47,7 @@ Partial Class ThisApp
 
                     If cc IsNot Nothing AndAlso tp IsNot Nothing AndAlso _
                         tp.Visible = True Then
-                        cc.ShowData(AppIns)
+                        cc.ShowData(AppIns, False, False, True, False)
                     End If
                 End If
             Catch ex As System.Exception
@@ -265,7 +265,7 @@ Partial Class ThisApp
                     ' hidden pane is not refreshed.
                     If cc IsNot Nothing AndAlso tp IsNot Nothing AndAlso _
                         tp.Visible = True Then
-                        cc.ShowData(AppIns)
+                        cc.ShowData(AppIns, False, False, True, False)
                     End If
                 End If
             Catch ex As System.Exception
@@ -458,7 +458,7 @@ Partial Class ThisApp
 
                     If cc IsNot Nothing AndAlso tp IsNot Nothing AndAlso _
                         tp.Visible = True Then
-                        cc.ShowData(AppIns)
+                        cc.ShowData(AppIns, False, False, True, False)
                     End If
                 End If
             Catch ex As System.Exception
@@ -738,7 +738,7 @@ Partial Class ThisApp
 
                     If cc IsNot Nothing AndAlso tp IsNot Nothing AndAlso _
                         tp.Visible = True Then
-                        cc.ShowData(AppIns)
+                        cc.ShowData(AppIns, False, False, True, False)
                     End If
                 End If
             Catch ex As System.Exception

@@ -544,6 +544,10 @@ Friend Class Categories
                 End If
                 DeletedCategories.Append(oItem.GetCategoryListItem())
 
+                ' Members are detached before ItemRemove is raised, and before the delete is
+                ' recorded, so that an undo restores the category before its items.
+                oItem.DeleteFromMember()
+
                 Dim App As Application = ThisApp.Application
                 Dim Actions As Actions = App.Actions
                 ' During undo or redo, no undo entry is written and the status is left as it
@@ -557,9 +561,6 @@ Friend Class Categories
                     oItem.Status = CategoryListItem.CategoryStatusEnum.Deleted
 
                 End If
-
-                ' Members are detached before ItemRemove is raised.
-                oItem.DeleteFromMember()
 
                 Raise_ItemRemove(key)
 
@@ -633,9 +634,9 @@ Friend Class Categories
             Dim oCatItem As CategoryListItem = Nothing
             For i As Integer = 1 To List.Count
                 oCatItem = List.Item(i)
-                ' A shortcut of 0 means none. The first item that uses a shortcut keeps it,
-                ' and later duplicates are set to 0.
-                If oCatItem.ShortCut Then
+                ' A shortcut of 0 means none and -2 keeps the current one. The first item that
+                ' uses a shortcut keeps it, and later duplicates are set to 0.
+                If oCatItem.ShortCut > 0 Then
                     If Not Registry.Add(oCatItem.ShortCut) Then
                         oCatItem.ShortCut = 0
                     End If

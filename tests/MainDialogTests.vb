@@ -260,6 +260,38 @@ Public Class MainDialogTests
     End Sub
 
     <Fact>
+    Public Sub UndoOfARenameOrADeleteOnItemsPutsTheCategoryBackOnThemAndRedoAgain()
+        Using s As New Session()
+            s.Open()
+            s.OpenFolders("Inbox")
+            s.SelectCat("Blue")
+            s.Dialogs.Then(Sub(f)
+                               Ctl(Of TextBox)(f, "txtNew").Text = "Navy"
+                               Ctl(Of Button)(f, "cmdOK").PerformClick()
+                           End Sub)
+            s.Main.mnuEditCat.PerformClick()
+            Assert.Equal("2", s.Main.fgCat.TextMatrix(s.CatRow("Navy"), 4))
+            s.Main.mnuUndo.PerformClick()
+            Pump()
+            Assert.DoesNotContain("Navy", s.CatNames())
+            Assert.Equal("2", s.Main.fgCat.TextMatrix(s.CatRow("Blue"), 4))
+            s.Main.mnuRedo.PerformClick()
+            Pump()
+            Assert.DoesNotContain("Blue", s.CatNames())
+            Assert.Equal("2", s.Main.fgCat.TextMatrix(s.CatRow("Navy"), 4))
+            s.SelectCat("Red")
+            s.Dialogs.Answer("Yes")
+            s.Main.mnuDelFromML.PerformClick()
+            Assert.DoesNotContain("Red", s.CatNames())
+            s.Main.mnuUndo.PerformClick()
+            Pump()
+            Assert.Equal("1", s.Main.fgCat.TextMatrix(s.CatRow("Red"), 4))
+            s.Save()
+            Assert.Contains("subject=""First"" categories=""Navy, Red""", s.QuitAndRead())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExportedTxtAndCsvAreImportedAgainAndTheTrialImportsTen()
         ' The file dialogs of mnuExport and mnuImport are Mono's own windows; the test calls what
         ' they call with the chosen file, under the edit lock as the handlers take it.
@@ -291,6 +323,26 @@ Public Class MainDialogTests
             Finally
                 cats.UnlockEdit()
             End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnImportWithoutShortcutsKeepsTheShortcutsOfTheExistingCategories()
+        Using s As New Session(extraMasterlist:="<category name=""Supplier"" color=""1"" keyboardShortcut=""3"" guid=""{44444444-4444-4444-4444-444444444444}"" renameOnFirstUse=""0""/><category name=""Important"" color=""2"" keyboardShortcut=""4"" guid=""{55555555-5555-5555-5555-555555555555}"" renameOnFirstUse=""0""/>")
+            s.Open()
+            Dim cats As Categories = ThisApp.Application.Categories
+            Dim before As Integer() = {cats.Item("Supplier", True).ShortCut, cats.Item("Important", True).ShortCut}
+            Assert.DoesNotContain(0, before)
+            Dim reg As String = Path.Combine(s.Host.Root, "list.reg")
+            IO.File.WriteAllText(reg, "[HKEY_CURRENT_USER\Software\Microsoft\Office\Outlook\Categories]" & vbCrLf & """MasterList""=""Zeta;Supplier;Important""" & vbCrLf)
+            cats.LockEdit(True)
+            Try
+                cats.ImportMasterlist(reg, 0)
+            Finally
+                cats.UnlockEdit()
+            End Try
+            Assert.NotNull(cats.Item("Zeta", True))
+            Assert.Equal(before, {cats.Item("Supplier", True).ShortCut, cats.Item("Important", True).ShortCut})
         End Using
     End Sub
 

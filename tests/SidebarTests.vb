@@ -209,6 +209,24 @@ Public Class SidebarTests
     End Sub
 
     <Fact>
+    Public Sub AMeetingRequestsPaneFollowsACategoryChangeOfTheItem()
+        Using s As New Session()
+            Dim request As Ol.OutlookItemBase = Ol.OutlookItemBase.CreateForMessageClass("IPM.Schedule.Meeting.Request")
+            request.Subject = "Supplier review"
+            request.Categories = "Red"
+            s.Host.Mailbox.DefaultStore.GetDefaultFolder(Ol.OlDefaultFolders.olFolderInbox).AddItem(request)
+            request.Display()
+            Pump()
+            Dim qc As QCCtrl = s.InspectorQc
+            Assert.Equal(CheckEnum.Checked, s.CheckOf("Red", qc))
+            request.Categories = "Blue, Green"
+            Pump()
+            Assert.Equal(CheckEnum.Unchecked, s.CheckOf("Red", qc))
+            Assert.Equal(CheckEnum.Checked, s.CheckOf("Green", qc))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ClosingOrSendingAnUncategorizedMailShowsTheReminder()
         Using s As New Session()
             ThisApp.Settings.ForceCategoryForMailItem = Settings.ForceCategory.Reminder
@@ -355,6 +373,39 @@ Public Class SidebarTests
                 Assert.Equal(c.Item2, vf.Join)
             Next
             Assert.True(s.Qc.tbFilterCondEqual.Checked)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ADoubleClickCopiesThePlainNameOfACategoryOutsideTheMasterList()
+        Using s As New Session()
+            s.Item("Second").Categories = "Orphan"
+            s.SelectItems("Second")
+            s.SelectRow("Orphan")
+            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(s.Qc.fg, New Object() {EventArgs.Empty})
+            s.SelectItems("Third")
+            s.Qc.tbPasteCategories.PerformClick()
+            Pump()
+            Assert.Equal("Orphan", s.Item("Third").Categories)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheSearchHistoryShowsTheNewestFirstAlsoAfterARestartAndDropsTheOldest()
+        Using s As New Session()
+            For Each text As String In {"sup", "pro"}
+                s.Qc.cboSearch.Text = text
+                GetType(Control).GetMethod("OnLostFocus", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(s.Qc.cboSearch, New Object() {EventArgs.Empty})
+                Press(s.Qc, Keys.Escape)
+            Next
+            Assert.Equal({"pro", "sup"}, s.Qc.cboSearch.Items.Cast(Of String)().ToArray())
+            s.Restart()
+            Assert.Equal({"pro", "sup"}, s.Qc.cboSearch.Items.Cast(Of String)().ToArray())
+            GetType(Settings).GetProperty("MaxCountCategoryFilter", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(ThisApp.Settings, 2)
+            s.Qc.cboSearch.Text = "fin"
+            GetType(Control).GetMethod("OnLostFocus", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(s.Qc.cboSearch, New Object() {EventArgs.Empty})
+            s.Restart()
+            Assert.Equal("fin;pro;", File.ReadAllText(Path.Combine(s.Host.UserData, "QcFilter.txt")))
         End Using
     End Sub
 
