@@ -290,6 +290,7 @@ Friend Class Application
       End If
 
     Finally
+      If fmCatGroups IsNot Nothing Then fmCatGroups.Dispose()
       If restartSync = True Then
         SyncHelper.SyncContinue()
       End If

@@ -296,8 +296,9 @@ Partial Friend Class frmMain
       '   ShowDialog as Boolean
       '------------------------------------------------------------------------
       Try
-         Dim fm As New frmPrint
-         fm.Display(ShowDialog, Me, Nothing)
+         Using fm As New frmPrint
+            fm.Display(ShowDialog, Me, Nothing)
+         End Using
       Catch ex As Exception
          Log.WriteMsg(ex)
          MsgBox(ex.Message, MsgBoxStyle.Information)

@@ -506,8 +506,9 @@ Partial Friend Class frmMain
                         SyncWorker.SyncHalt()
                     End If
 
-                    Dim FM As New frmMapGalmevio
-                    FM.Display(Me, Me)
+                    Using FM As New frmMapGalmevio
+                        FM.Display(Me, Me)
+                    End Using
 
                     If SyncEnabled Then
                         ' resume syncronization
@@ -534,6 +535,7 @@ Partial Friend Class frmMain
                 If bValidate Then DisplayMasterlist(DisplayAction.Refresh, True)
                 FM = New frmCopyLists
                 FM.Display(Nothing)
+                FM.Dispose()
             End If
         Catch ex As Exception
             Log.WriteMsg(ex)

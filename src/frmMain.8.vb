@@ -492,6 +492,7 @@ Partial Friend Class frmMain
             If CalledByQc Then IsLocked = _Categories.LockEdit(True)
             fm = New frmCategory
             fm.Display(CalledByQc, Permissions, EditList, AddList, CalledByQc, Me)
+            fm.Dispose()
         Finally
             If IsLocked Then IsLocked = _Categories.UnlockEdit
             _CalledByQc = False
@@ -531,6 +532,7 @@ Partial Friend Class frmMain
             End If
         Finally
             _CalledByQc = False
+            fm.Dispose()
         End Try
     End Sub
 
@@ -637,6 +639,7 @@ Partial Friend Class frmMain
             If IsLocked Then IsLocked = _Categories.UnlockEdit
         End Try
         If fm.Saved Then DisplayMasterlist(True)
+        fm.Dispose()
     End Sub
 
 #End Region

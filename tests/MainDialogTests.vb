@@ -172,13 +172,18 @@ Public Class MainDialogTests
             s.Drop("Red", "ctxMoveItem")
             s.Save()
             Assert.Equal("Red", s.InboxItem("Second").Categories)
+            s.SelectCat("(No category)")
+            s.SelectItems("Third")
+            s.Drop("Green")
+            s.Save()
+            Assert.Equal("Green", s.InboxItem("Third").Categories)
             s.SelectCat("Red")
             s.SelectItems("First", "Second")
-            s.Drop("(No category)", "ctxMoveItem")
+            s.Drop("(No category)")
             s.Save()
             Assert.Equal("", s.InboxItem("First").Categories)
             Assert.Equal("", s.InboxItem("Second").Categories)
-            Assert.Equal("3", s.Main.fgCat.TextMatrix(s.CatRow("(No category)"), 4))
+            Assert.Equal("2", s.Main.fgCat.TextMatrix(s.CatRow("(No category)"), 4))
         End Using
     End Sub
 
@@ -347,22 +352,59 @@ Public Class MainDialogTests
     End Sub
 
     <Fact>
+    Public Sub TheDialogsAreDisposedOnceClosedSoNoneIsLeftToTheFinalizer()
+        Using s As New Session()
+            s.Open()
+            s.OpenFolders("Inbox")
+            Dim shown As New List(Of Form)
+            s.Dialogs.Then(Sub(f)
+                               shown.Add(f)
+                               s.Dialogs.Then(Sub(p)
+                                                  shown.Add(p)
+                                                  ChooseColour(p, 3)
+                                              End Sub)
+                               Ctl(Of Button)(f, "cmdColor").PerformClick()
+                               f.Close()
+                           End Sub)
+            s.Main.mnuNewCat.PerformClick()
+            s.SelectCat("Blue")
+            s.SelectItems("First")
+            For Each menu As ToolStripMenuItem In {s.Main.mnuAssign, s.Main.mnuCatGroups}
+                s.Dialogs.Then(Sub(f)
+                                   shown.Add(f)
+                                   f.Close()
+                               End Sub)
+                menu.PerformClick()
+                Pump()
+            Next
+            Assert.Equal({"frmCategory", "ColorPickerDialog", "frmAssign", "frmCatGroups"}, shown.Select(Function(f) f.GetType().Name).ToArray())
+            Assert.All(shown, Sub(f) Assert.True(f.IsDisposed, f.GetType().Name))
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExtrasMenuOpensCopyListsAndMapFoldersAndPrintShowsThePreview()
         Using s As New Session()
             s.Open()
             Dim seen As New List(Of String)
+            Dim dialogs As New List(Of Form)
             s.Dialogs.Then(Sub(f)
                                seen.Add(f.GetType().Name)
+                               dialogs.Add(f)
                                f.Close()
                            End Sub)
             s.Main.mnuCopyList.PerformClick()
             s.Dialogs.Then(Sub(f)
                                seen.Add(f.GetType().Name)
+                               dialogs.Add(f)
                                f.Close()
                            End Sub)
             s.Main.mnuMapFolders.PerformClick()
             s.Dialogs.Then(Sub(f)
                                seen.Add(f.GetType().Name)
+                               dialogs.Add(f)
                                ' Mono says "No printers are installed." over the preview where no printer is set up.
                                For n As Integer = 1 To 2
                                    s.Dialogs.Then(Sub(p)
@@ -376,6 +418,7 @@ Public Class MainDialogTests
             s.Main.mnuPrintCats.PerformClick()
             Assert.Equal({"frmCopyLists", "frmMapGalmevio", "frmPrint"}, seen.Take(3).ToArray())
             Assert.Contains("PrintPreviewDialog", seen)
+            Assert.All(dialogs, Sub(f) Assert.True(f.IsDisposed, f.GetType().Name))
         End Using
     End Sub
 
@@ -512,27 +555,19 @@ Public Class MainDialogTests
         End Sub
 
         ''' <summary>
-        ''' Drags the selected items onto a category row and picks the drop menu's entry.
+        ''' Drags the selected items with the mouse (xdotool, as a user's hand) onto a category row:
+        ''' with the left button, or with the right one and then the drop menu's entry.
         ''' </summary>
-        Friend Sub Drop(category As String, menuItem As String)
+        Friend Sub Drop(category As String, Optional menuItem As String = Nothing)
             Dim fm = Main
-            Dim data = New DataObject()
-            Dim pt As Drawing.Point = fm.fgCat.PointToScreen(RowPoint(fm.fgCat, CatRow(category)))
-            ' The drag starts on the item list, as its MouseMove does.
-            Dim field = GetType(frmMain).GetField("_DragItem", BindingFlags.Instance Or BindingFlags.NonPublic)
-            Dim items As New Collection
-            For i As Integer = 0 To fm.fgItem.SelectedRows - 1
-                items.Add(ThisApp.Application.OutlookItems(CStr(fm.fgItem.RowData(fm.fgItem.SelectedRow(i)))))
-            Next
-            Dim drag As Object = Activator.CreateInstance(field.FieldType, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, New Object() {DragDropEffects.Copy Or DragDropEffects.Move, items}, Nothing)
-            field.SetValue(fm, drag)
-            ' The drop reads the row under the mouse pointer.
-            Cursor.Position = pt
-            Pump()
-            Dim args As New DragEventArgs(CType(drag, IDataObject), 0, pt.X, pt.Y, DragDropEffects.Copy Or DragDropEffects.Move, DragDropEffects.Copy)
-            Invoke(fm, "fgCat_DragOver", fm.fgCat, args)
-            Invoke(fm, "fgCat_DragDrop", fm.fgCat, args)
-            Pump()
+            Dim rc As Drawing.Rectangle = fm.fgItem.GetCellRect(fm.fgItem.SelectedRow(0), 1)
+            Dim start As Drawing.Point = fm.fgItem.PointToScreen(New Drawing.Point(rc.Left + 5, rc.Top + 5))
+            Dim target As Drawing.Point = fm.fgCat.PointToScreen(RowPoint(fm.fgCat, CatRow(category)))
+            Dim hand As Process = Process.Start("xdotool", String.Format("mousemove {0} {1} mousedown {4} sleep 0.3 mousemove {5} {1} sleep 0.3 mousemove {2} {6} sleep 0.2 mousemove {2} {3} sleep 0.2 mousemove {5} {3} sleep 0.3 mouseup {4}",
+                                                                        start.X, start.Y, target.X, target.Y, If(menuItem Is Nothing, 1, 3), start.X + 20, target.Y + 4))
+            WaitFor(Function() hand.HasExited)
+            Pump(500)
+            If menuItem Is Nothing Then Return
             Dim menu As ToolStripItem = fm.ctxDrop.Items.Cast(Of ToolStripItem)().First(Function(x) x.Name = menuItem)
             menu.PerformClick()
             fm.ctxDrop.Close()

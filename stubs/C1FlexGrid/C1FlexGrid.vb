@@ -1856,6 +1856,20 @@ Namespace C1.Win.C1FlexGrid
         Private _pendingSingleRow As Integer = -1
         Private _mouseCellRow As Integer = -1
         Private _mouseCellCol As Integer = -1
+        Private _dragging As Boolean
+
+        ''' <summary>
+        ''' As on Windows, the grid raises no MouseMove while its drag loop runs (Mono's loop sends
+        ''' the source a move without a button right after the drag starts).
+        ''' </summary>
+        Public Shadows Function DoDragDrop(ByVal data As Object, ByVal allowedEffects As DragDropEffects) As DragDropEffects
+            _dragging = True
+            Try
+                Return MyBase.DoDragDrop(data, allowedEffects)
+            Finally
+                _dragging = False
+            End Try
+        End Function
 
         Private ReadOnly Property CanResizeColumns As Boolean
             Get
@@ -1952,6 +1966,7 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+            If _dragging Then Return
             If _resizeCol >= 0 Then
                 _cols(_resizeCol).Width = Math.Max(2, _resizeStartW + e.X - _resizeStartX)
                 Changed()
