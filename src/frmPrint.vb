@@ -12,6 +12,7 @@ Friend Class frmPrint
     Private _owner As System.Windows.Forms.IWin32Window = Nothing
     Private _Main As frmMain = Nothing
     Private _Title As String = ""
+    Private _Heading As String = ""
 
     ' Page data, built by CreateDocument and read by PrintPage
     Private WithEvents _Document As PrintDocument = Nothing
@@ -107,22 +108,24 @@ Friend Class frmPrint
         Dim CellText As String
         Dim Cat As Category = Nothing
 
+        ' The heading follows the current choice, unless a title was handed to Display.
+        _Heading = _Title
         If optCategoryItems.Checked Then
             fg = _Main.fgItem
             Cols.AddRange(New Integer() {ItemGrid.Subject, ItemGrid.Lastmodify, ItemGrid.Categories, ItemGrid.Folder})
             Cat = _Main.CurrentCategory
-            If _Title.Length = 0 AndAlso Cat IsNot Nothing Then
+            If _Heading.Length = 0 AndAlso Cat IsNot Nothing Then
                 If Cat.Key = Categories.DEFAULT_CATEGORY_KEY Then
-                    _Title = String.Format(GetResource(2011), ThisApp.GetResource(4018))
+                    _Heading = String.Format(GetResource(2011), ThisApp.GetResource(4018))
                 Else
-                    _Title = String.Format(GetResource(2011), Cat.Name)
+                    _Heading = String.Format(GetResource(2011), Cat.Name)
                 End If
             End If
         Else
             fg = _Main.fgCat
             Cols.AddRange(New Integer() {CatGrid.Name, CatGrid.ItemDate, CatGrid.DateCol, CatGrid.Count})
             CheckCols.AddRange(New Integer() {CatGrid.ItemDate, CatGrid.DateCol})
-            If _Title.Length = 0 Then _Title = GetResource(2010)
+            If _Heading.Length = 0 Then _Heading = GetResource(2010)
         End If
         Cols.RemoveAll(Function(c) fg.ColHidden(c))
 
@@ -149,7 +152,7 @@ Friend Class frmPrint
         Next
 
         _Document = New PrintDocument
-        _Document.DocumentName = _Title
+        _Document.DocumentName = _Heading
         Return _Document
     End Function
 
@@ -162,7 +165,11 @@ Friend Class frmPrint
     ''' as fit. The columns share the page width in the ratio of the grid's column widths.
     ''' </summary>
     Private Sub _Document_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs) Handles _Document.PrintPage
-        Dim Bounds As Rectangle = e.MarginBounds
+        ' Drawn in points: Mono's printer graphics place text right only there (in the default
+        ' 1/100 inch the rectangle form of DrawString draws nothing and the point form lands
+        ' 100/72 too far right and down).
+        e.Graphics.PageUnit = GraphicsUnit.Point
+        Dim Bounds As New RectangleF(e.MarginBounds.X * 0.72F, e.MarginBounds.Y * 0.72F, e.MarginBounds.Width * 0.72F, e.MarginBounds.Height * 0.72F)
         Dim Total As Single = 0
         Dim x As Single
         Dim y As Single = Bounds.Top
@@ -177,7 +184,7 @@ Friend Class frmPrint
             Dim LineHeight As Single = Normal.GetHeight(e.Graphics) + 2
 
             If _NextLine = 0 Then
-                e.Graphics.DrawString(_Title, Big, Brushes.Black, Bounds.Left, y)
+                e.Graphics.DrawString(_Heading, Big, Brushes.Black, Bounds.Left, y)
                 y += Big.GetHeight(e.Graphics) * 2
             End If
 

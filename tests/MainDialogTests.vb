@@ -423,6 +423,48 @@ Public Class MainDialogTests
     End Sub
 
     <Fact>
+    Public Sub PrintingPutsTheHeadingTheColumnHeaderAndEachRowOnThePrinter()
+        Using s As New Session()
+            s.Open()
+            s.OpenFolders("Inbox")
+            s.SelectCat("Blue")
+            Dim PrintAndRead = Function(choose As Action(Of Form)) As String
+                                   Dim before As Date = Now
+                                   s.Dialogs.Then(Sub(f)
+                                                      choose(f)
+                                                      s.Dialogs.Then(Sub(p) AllControls(p).OfType(Of Button)().First(Function(b) {"OK", "Print"}.Contains(b.Text.Replace("&", ""))).PerformClick())
+                                                      Ctl(Of Button)(f, "cmdPrint").PerformClick()
+                                                  End Sub)
+                                   s.Main.mnuPrintCats.PerformClick()
+                                   Dim pdf As String = Nothing
+                                   Assert.True(WaitFor(Function()
+                                                           pdf = Directory.GetFiles(Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF"), "*.pdf").FirstOrDefault(Function(x) File.GetLastWriteTime(x) >= before.AddSeconds(-1))
+                                                           Return pdf IsNot Nothing
+                                                       End Function))
+                                   Threading.Thread.Sleep(1000)
+                                   Using text As Process = Process.Start(New ProcessStartInfo("pdftotext", "-layout """ & pdf & """ -") With {.RedirectStandardOutput = True, .UseShellExecute = False})
+                                       Return Words(text.StandardOutput.ReadToEnd())
+                                   End Using
+                               End Function
+            ' The preview of the items first: the category list printed next is still headed as one.
+            Dim list As String = PrintAndRead(Sub(f)
+                                                  Ctl(Of RadioButton)(f, "optCategoryItems").Checked = True
+                                                  s.Dialogs.Then(Sub(p) p.Close())
+                                                  Ctl(Of Button)(f, "cmdPreview").PerformClick()
+                                                  Ctl(Of RadioButton)(f, "optCategories").Checked = True
+                                                  Ctl(Of RadioButton)(f, "optAllItems").Checked = True
+                                              End Sub)
+            Assert.StartsWith("Category list Category Masterlist Private Use", list)
+            Assert.Contains("Blue x x 2", list)
+            Assert.Contains("Red x x 1", list)
+            Dim items As String = PrintAndRead(Sub(f) Ctl(Of RadioButton)(f, "optCategoryItems").Checked = True)
+            Assert.StartsWith("Category: Blue Subject", items)
+            Assert.Contains("First", items)
+            Assert.Contains("Second", items)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ARenamedCategoryIsRenamedInTheRulesWhenSaved()
         Using s As New Session()
             s.Open()
