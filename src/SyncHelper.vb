@@ -974,8 +974,8 @@ Friend Class SyncHelper
 
   ''' <summary>
   ''' Compares the current lists with the last baseline, fills SC and returns True when anything
-  ''' changed. Private categories are never exported as added or edited: a new or changed private
-  ''' category is listed as deleted, so the server drops it.
+  ''' changed. Private categories are never exported as added or edited: a changed private
+  ''' category is listed as deleted, so the server drops it, and a new one is not listed.
   ''' </summary>
   Private Function CheckForChanges( _
       ByVal SC As SyncLists _
@@ -1006,9 +1006,9 @@ Friend Class SyncHelper
       '
       oldCat = Me._LastCategoryList(cat.Name)
       If oldCat Is Nothing Then
-        If cat.IsPrivate Then
-          SC.DeletedCategories.Append(cat)
-        Else
+        ' A private category that was never synced is not sent: the shared list may hold one of
+        ' that name that this profile never received.
+        If Not cat.IsPrivate Then
           SC.AddedCategories.Append(cat)
         End If
         forceSync = True
@@ -2909,6 +2909,15 @@ Friend Class SyncHelper
 
 #Region " Read, Write, Get, Set "
 
+      ''' <summary>
+      ''' The sync data the server data was read for.
+      ''' </summary>
+      Friend ReadOnly Property Parent() As SyncHelper.Data
+        Get
+          Return Me._Parent
+        End Get
+      End Property
+
       Friend ReadOnly Property CatLists() As SyncHelper.Data.Server.CategoryLists
         Get
           Return Me._CatLists
@@ -3724,7 +3733,8 @@ Friend Class SyncHelper
         SyncData = methodResult.Data
       End If
 
-      If Not SyncData Is Nothing Then
+      ' A read made for another root folder, before switchDb chose this one, is not taken.
+      If Not SyncData Is Nothing AndAlso SyncData.Parent.Rootfolder = Me.Rootfolder Then
         Me._ServerData = SyncData
         Return True
       Else

@@ -80,6 +80,49 @@ Public Class SyncTests
     End Sub
 
     <Fact>
+    Public Sub AProfileThatJoinsKeepsTheSharedCategoriesItAlsoHolds()
+        Const Customer As String = "<category name=""Customer"" color=""7"" keyboardShortcut=""0"" guid=""{44444444-4444-4444-4444-444444444444}"" renameOnFirstUse=""0""/>"
+        Using root As New SharedRoot(), a As New Profile(), b As New Profile(Customer)
+            root.Config(SyncWorker.SyncDirection.Both)
+            a.Start()
+            Join(root)
+            Dim groups = ThisApp.Application.PublicGroups
+            Edit(Sub(c)
+                     c.Add("Customer", True, False, , 7)
+                     groups.Add("Team").Append(c.Item("Customer", True).GetCategoryListItem())
+                     groups.Save()
+                 End Sub)
+            Assert.True(WaitFor(Function() ServerNames(root).Contains("Customer") AndAlso File.ReadAllText(root.ServerList).Contains("Team")))
+            a.Settle()
+            a.Quit()
+
+            ' B's master list holds Customer too, private at its first start like all its categories.
+            b.Start()
+            Dim privateCats = ThisApp.Application.PrivateCategories
+            Assert.True(privateCats.ItemExists("Customer"))
+            Assert.True(WaitFor(Function() Not privateCats.ItemExists("Customer")))
+            b.Settle()
+            WaitTicks(2)
+            Assert.Equal({"Customer"}, ServerNames(root))
+            Assert.Contains("<group name=""Team""><categories><category name=""Customer""", File.ReadAllText(root.ServerList))
+            Assert.True(privateCats.ItemExists("Red"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AReadMadeForTheFolderBeforeASwitchIsNotTaken()
+        Using root As New SharedRoot(), host As New AddinHost()
+            root.Config(SyncWorker.SyncDirection.Both)
+            ' Switched before the first tick takes the start-up read, which was made without a root folder.
+            ThisApp.Application.SyncHelper.switchDb(ThisApp.Settings, root.Folder, True)
+            ThisApp.Settings.Read(False)
+            ThisApp.Application.SyncHelper.SyncStart()
+            WaitTicks(2)
+            Assert.StartsWith(root.Folder, ThisApp.Settings.SyncData.ServerData.CurrentListFullname)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PublicGroupsTravelToTheOtherProfile()
         Using root As New SharedRoot(), a As New Profile(), b As New Profile()
             root.Config(SyncWorker.SyncDirection.Both)
@@ -147,6 +190,7 @@ Public Class SyncTests
             Join(root)
             WaitTicks(5)
             Dim temp = ThisApp.Settings.SyncData.LocalDownloadPath
+            Directory.CreateDirectory(temp)
             File.WriteAllText(temp & "Categories [50].xml", "not a list")
             File.WriteAllText(temp & "Export [50].xml", "<other/>")
             Dim invalid = temp & "invalid"
@@ -261,10 +305,6 @@ Public Class SyncTests
 
     ''' <summary>What DisplaySettings does after frmDirectory chose the folder: switch, read the settings again, start sync.</summary>
     Private Shared Sub Join(root As SharedRoot)
-        ' The settings read begun at start-up must have landed first, or its result (without a root
-        ' folder) replaces the switched one on a later tick.
-        Assert.True(WaitFor(Function() Not SyncHelper.Data.Reader.AsyncMethod.IsRunning))
-        WaitTicks(1)
         ThisApp.Application.SyncHelper.switchDb(ThisApp.Settings, root.Folder, True)
         ThisApp.Settings.Read(False)
         ThisApp.Application.SyncHelper.SyncStart()
@@ -366,9 +406,9 @@ Public Class SyncTests
             Assert.True(WaitFor(Function() File.Exists(Path.Combine(UserData, "LastConfig.ini"))), "no LastConfig.ini")
         End Sub
 
-        Friend Sub New()
+        Friend Sub New(Optional extraMasterlist As String = "")
             Directory.CreateDirectory(_Root)
-            File.WriteAllText(Path.Combine(_Root, "mailbox.xml"), AddinHost.SampleMailbox)
+            File.WriteAllText(Path.Combine(_Root, "mailbox.xml"), AddinHost.SampleMailbox.Replace("</categories>", extraMasterlist & "</categories>"))
         End Sub
 
         Friend Sub Start()
