@@ -165,11 +165,14 @@ Friend Class frmPrint
     ''' as fit. The columns share the page width in the ratio of the grid's column widths.
     ''' </summary>
     Private Sub _Document_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs) Handles _Document.PrintPage
-        ' Drawn in points: Mono's printer graphics place text right only there (in the default
-        ' 1/100 inch the rectangle form of DrawString draws nothing and the point form lands
-        ' 100/72 too far right and down).
-        e.Graphics.PageUnit = GraphicsUnit.Point
-        Dim Bounds As New RectangleF(e.MarginBounds.X * 0.72F, e.MarginBounds.Y * 0.72F, e.MarginBounds.Width * 0.72F, e.MarginBounds.Height * 0.72F)
+        Dim Bounds As RectangleF = e.MarginBounds
+        ' The printer's page is drawn in points: Mono's printer graphics place text right only
+        ' there (in the default 1/100 inch the rectangle form of DrawString draws nothing and the
+        ' point form lands 100/72 too far right and down). The preview keeps the default unit.
+        If Not _Document.PrintController.IsPreview Then
+            e.Graphics.PageUnit = GraphicsUnit.Point
+            Bounds = New RectangleF(Bounds.X * 0.72F, Bounds.Y * 0.72F, Bounds.Width * 0.72F, Bounds.Height * 0.72F)
+        End If
         Dim Total As Single = 0
         Dim x As Single
         Dim y As Single = Bounds.Top
