@@ -48,12 +48,7 @@ Public Class MainDialogTests
             s.Main.mnuNewCat.PerformClick()
             Assert.Contains("Yellow", s.CatNames())
             Assert.Equal(3, ThisApp.Application.Categories.Item("Yellow", True).Color)
-            s.SelectCat("Red")
-            s.Dialogs.Then(Sub(f)
-                               Ctl(Of TextBox)(f, "txtNew").Text = "Crimson"
-                               Ctl(Of Button)(f, "cmdOK").PerformClick()
-                           End Sub)
-            s.Main.mnuEditCat.PerformClick()
+            s.Rename("Red", "Crimson")
             Assert.Contains("Crimson", s.CatNames())
             Assert.DoesNotContain("Red", s.CatNames())
             s.Save()
@@ -75,12 +70,7 @@ Public Class MainDialogTests
                                Ctl(Of Button)(f, "cmdCancel").PerformClick()
                            End Sub)
             s.Main.mnuNewCat.PerformClick()
-            s.SelectCat("Red")
-            s.Dialogs.Then(Sub(f)
-                               Ctl(Of TextBox)(f, "txtNew").Text = " ; "
-                               Ctl(Of Button)(f, "cmdOK").PerformClick()
-                           End Sub)
-            s.Main.mnuEditCat.PerformClick()
+            s.Rename("Red", " ; ")
             Assert.Equal({"(No category)", "Blue", "Green", "Red"}, s.CatNames())
             Dim cats As Categories = ThisApp.Application.Categories
             cats.LockEdit(True)
@@ -269,12 +259,7 @@ Public Class MainDialogTests
         Using s As New Session()
             s.Open()
             s.OpenFolders("Inbox")
-            s.SelectCat("Blue")
-            s.Dialogs.Then(Sub(f)
-                               Ctl(Of TextBox)(f, "txtNew").Text = "Navy"
-                               Ctl(Of Button)(f, "cmdOK").PerformClick()
-                           End Sub)
-            s.Main.mnuEditCat.PerformClick()
+            s.Rename("Blue", "Navy")
             Assert.Equal("2", s.Main.fgCat.TextMatrix(s.CatRow("Navy"), 4))
             s.Main.mnuUndo.PerformClick()
             Pump()
@@ -468,12 +453,7 @@ Public Class MainDialogTests
     Public Sub ARenamedCategoryIsRenamedInTheRulesWhenSaved()
         Using s As New Session()
             s.Open()
-            s.SelectCat("Blue")
-            s.Dialogs.Then(Sub(f)
-                               Ctl(Of TextBox)(f, "txtNew").Text = "Navy"
-                               Ctl(Of Button)(f, "cmdOK").PerformClick()
-                           End Sub)
-            s.Main.mnuEditCat.PerformClick()
+            s.Rename("Blue", "Navy")
             s.Save()
             Dim xml As String = s.QuitAndRead()
             Assert.Contains("<condition kind=""category"" values=""Navy"" />", xml)
@@ -578,6 +558,16 @@ Public Class MainDialogTests
         Friend Sub SelectCat(name As String)
             Main.fgCat.Select(CatRow(name), 0)
             Pump()
+        End Sub
+
+        ''' <summary>"Edit categories" on one category: the new name typed, OK.</summary>
+        Friend Sub Rename(category As String, newName As String)
+            SelectCat(category)
+            Dialogs.Then(Sub(f)
+                             Ctl(Of TextBox)(f, "txtNew").Text = newName
+                             Ctl(Of Button)(f, "cmdOK").PerformClick()
+                         End Sub)
+            Main.mnuEditCat.PerformClick()
         End Sub
 
         Friend Function ItemSubjects() As String()

@@ -113,10 +113,8 @@ Public Class SyncTests
     Public Sub AReadMadeForTheFolderBeforeASwitchIsNotTaken()
         Using root As New SharedRoot(), host As New AddinHost()
             root.Config(SyncWorker.SyncDirection.Both)
-            ' Switched before the first tick takes the start-up read, which was made without a root folder.
-            ThisApp.Application.SyncHelper.switchDb(ThisApp.Settings, root.Folder, True)
-            ThisApp.Settings.Read(False)
-            ThisApp.Application.SyncHelper.SyncStart()
+            ' Joined before the first tick takes the start-up read, which was made without a root folder.
+            Join(root)
             WaitTicks(2)
             Assert.StartsWith(root.Folder, ThisApp.Settings.SyncData.ServerData.CurrentListFullname)
         End Using
