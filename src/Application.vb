@@ -422,6 +422,8 @@ Friend Class Application
         fmOption.Close()
       End If
       Return result
+    Finally
+      If fmOption IsNot Nothing Then fmOption.Dispose()
     End Try
 
   End Function

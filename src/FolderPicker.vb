@@ -281,7 +281,9 @@ Friend Class FolderPicker
         Picker._IgnoreJunk = IgnoreJunkFolder
         Picker._ShowHiddenFolders = ShowHiddenFolders
 
-        Return Picker.PickFolder
+        Using Picker
+            Return Picker.PickFolder
+        End Using
     End Function
     ''' <summary>
     ''' This overload sets neither a store kind nor a store list, so it relies on the dialog's own
@@ -304,7 +306,9 @@ Friend Class FolderPicker
         Picker._IgnoreJunk = IgnoreJunkFolder
         Picker._ShowHiddenFolders = ShowHiddenFolders
 
-        Return Picker.PickFolder
+        Using Picker
+            Return Picker.PickFolder
+        End Using
     End Function
     Friend Function PickFolder(StoreKind As fpStoreKind,
                            Optional DefaultSelection As Selection = Nothing,
@@ -327,7 +331,9 @@ Friend Class FolderPicker
         Picker._IgnoreJunk = IgnoreJunkFolder
         Picker._ShowHiddenFolders = ShowHiddenFolders
 
-        Return Picker.PickFolder
+        Using Picker
+            Return Picker.PickFolder
+        End Using
     End Function
     Friend Function PickFolder(StoreList As StoreList,
                            Optional DefaultSelection As Selection = Nothing,
@@ -350,7 +356,9 @@ Friend Class FolderPicker
         Picker._IgnoreJunk = IgnoreJunkFolder
         Picker._ShowHiddenFolders = ShowHiddenFolders
 
-        Return Picker.PickFolder
+        Using Picker
+            Return Picker.PickFolder
+        End Using
     End Function
 #End Region
 

@@ -292,8 +292,9 @@ Friend Class frmOption
 
     Private Sub cmdAutoCatRules_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAutoCatRules.Click
         Try
-            Dim fmRules As New frmAutoCatRules
-            fmRules.Display(_AutoCatRules, Me)
+            Using fmRules As New frmAutoCatRules
+                fmRules.Display(_AutoCatRules, Me)
+            End Using
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
             MsgBox(ex.Message, MsgBoxStyle.Information)
@@ -353,11 +354,12 @@ Friend Class frmOption
     ''' </summary>
     Private Sub cmdSyncRoot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSyncRoot.Click
         Try
-            Dim fmDirectory As New frmDirectory
-            If fmDirectory.Display(_Settings, Me) = DialogResult.OK Then
-                _RestartSync = True
-                ShowSyncFolder()
-            End If
+            Using fmDirectory As New frmDirectory
+                If fmDirectory.Display(_Settings, Me) = DialogResult.OK Then
+                    _RestartSync = True
+                    ShowSyncFolder()
+                End If
+            End Using
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
             MsgBox(ex.Message, MsgBoxStyle.Information)

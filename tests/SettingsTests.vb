@@ -160,6 +160,60 @@ Public Class SettingsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheSettingsDialogsAreDisposedOnceClosedAndAFailedChangeLeavesTheNextWorking()
+        Dim root As String = Path.Combine(Path.GetTempPath(), "cmshared-" & Guid.NewGuid().ToString("N"))
+        Dim underFile As String = Path.Combine(Path.GetTempFileName(), "shared")
+        Try
+            Using kept As New CommonSettingsKept(), host As New AddinHost(Mailbox())
+                For round As Integer = 1 To 3
+                    Dim shown As New List(Of Form)
+                    Dim message As String = Nothing
+                    Dim folder As String = root & round
+                    Dim changeTo = Function(dir As String) Sub(f As Form)
+                                                               shown.Add(f)
+                                                               DirectCast(f, frmDirectory).txtCMLPath.Text = dir
+                                                               DirectCast(f, frmDirectory).cmdOK.PerformClick()
+                                                           End Sub
+                    WithDialogs(Sub() Click(host, "Settings"),
+                          Sub(f As Form) PressOnTab(DirectCast(f, frmOption), "tabAutoCat", "cmdAutoCatRules"),
+                          Sub(f As Form)
+                              shown.Add(f)
+                              DirectCast(f, frmAutoCatRules).cmdCancel.PerformClick()
+                          End Sub,
+                          Sub(f As Form) PressOnTab(DirectCast(f, frmOption), "tabAutoCat", "cmdFolder1"),
+                          Sub(f As Form)
+                              shown.Add(f)
+                              f.Close()
+                          End Sub,
+                          Sub(f As Form) PressOnTab(DirectCast(f, frmOption), "tabSync", "cmdSyncRoot"),
+                          changeTo(underFile),
+                          Sub(f As Form)
+                              message = DialogText(f)
+                              f.Close()
+                          End Sub,
+                          Sub(f As Form) PressOnTab(DirectCast(f, frmOption), "tabSync", "cmdSyncRoot"),
+                          changeTo(folder),
+                          Sub(f As Form)
+                              shown.Add(f)
+                              DirectCast(f, frmOption).cmdOK.PerformClick()
+                          End Sub)
+                    Assert.Contains("could not be created", message)
+                    Assert.Equal({"frmAutoCatRules", "FolderPickerDialog", "frmDirectory", "frmDirectory", "frmOption"}, shown.Select(Function(f) f.GetType().Name).ToArray())
+                    Assert.All(shown, Sub(f) Assert.True(f.IsDisposed, f.GetType().Name))
+                    Assert.StartsWith(folder, ThisApp.Settings.SyncData.Rootfolder)
+                    GC.Collect()
+                    GC.WaitForPendingFinalizers()
+                Next
+            End Using
+        Finally
+            For round As Integer = 1 To 3
+                If Directory.Exists(root & round) Then Directory.Delete(root & round, True)
+            Next
+            File.Delete(Path.GetDirectoryName(underFile))
+        End Try
+    End Sub
+
 #End Region
 
 #Region "Auto-categorizer rules"
