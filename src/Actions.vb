@@ -26,7 +26,7 @@ Class Actions
             End If
 
             Dim Col As Collection = Nothing
-            If _BatchMode = False OrElse _BatchModeStart = True Then
+            If _BatchMode = False OrElse _BatchModeStart = True OrElse _Pos = 0 Then
                 'Nieuwe collection aanmaken
                 Col = New Collection
                 Col.Add(child)
