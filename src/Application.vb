@@ -404,6 +404,7 @@ Friend Class Application
         ' This runs for OK and Cancel alike. The dialog decides between a full SyncStart and
         ' resuming the halted sync.
         If restartSync = True Then
+          restartSync = False
           If fmOption.RestartSync = True Then
             SyncHelper.SyncStart()
           Else
@@ -421,6 +422,7 @@ Friend Class Application
       If fmOption IsNot Nothing Then
         fmOption.Close()
       End If
+      If restartSync = True Then SyncHelper.SyncContinue()
       Return result
     Finally
       If fmOption IsNot Nothing Then fmOption.Dispose()
