@@ -252,6 +252,7 @@ Friend Class AutoCategorizer
 	''' </summary>
 	Private Function GetContact(ByVal Adr As String) As OutlookApp.ContactItem
 		If Adr.Length = 0 Then Return Nothing
+		Adr = Adr.Replace("'", "''")
 		Dim fld As OutlookApp.Folder = Nothing
 		Dim itms As OutlookApp.Items = Nothing
 		Dim found As OutlookApp.ContactItem = Nothing
