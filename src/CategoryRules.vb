@@ -20,6 +20,7 @@ Friend Class CategoryRulesList
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
         End Try
+        Me.Changed = False
     End Sub
 
     Private Sub CreateList()
@@ -114,6 +115,10 @@ Friend Class CategoryRulesList
                                 ' and type are reset only here, so the next Outlook rule
                                 ' starts clean.
                                 If type Then
+                                    item.ActionCategories.Changed = False
+                                    item.ConditionCategories.Changed = False
+                                    item.ExceptionCategories.Changed = False
+                                    item.Changed = False
                                     item.SetOutlookRule(olrule, type)
                                     rules.Append(item)
                                     type = CategoryRule.RuleType.None
@@ -126,6 +131,7 @@ Friend Class CategoryRulesList
                     ' collection is kept because saving needs it.
                     If Not rules Is Nothing AndAlso rules.Count Then
                         rules.OutlookRules = olrules
+                        rules.Changed = False
                         _List.Add(rules)
                     End If
                 End If
@@ -319,7 +325,12 @@ Friend Class CategoryRules
                     ' Setting a Rule's properties does not persist them. The store's whole
                     ' Rules collection has to be saved, and this runs once for each changed
                     ' rule.
-                    _OutlookRules.Save()
+                    Try
+                        _OutlookRules.Save()
+                    Catch ex As Exception
+                        rule.Changed = True
+                        Throw
+                    End Try
                 End If
             Next
             Me.Changed = False
