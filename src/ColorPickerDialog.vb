@@ -162,6 +162,9 @@ Friend Class ColorPickerDialog
                         fg.Cell(CellPropertySettings.flexcpPicture, .Row, .Col) = imlColor.Images(.Index)
                     End If
                 End With
+                ' Restoring the previous hover cell may have painted the selected swatch with its
+                ' plain image, so the selected image is applied again here.
+                SelectCurrentColor()
                 With Cell
                     If (.Row > -1) AndAlso (.Col > -1) AndAlso (.Index > -1) Then
                         If (.Index <> _SelectedCell.Index) Then
@@ -172,9 +175,6 @@ Friend Class ColorPickerDialog
                     End If
                 End With
                 _CurrHoverCell = Cell
-                ' Restoring the previous hover cell may have painted the selected swatch with its
-                ' plain image, so the selected image is applied again here.
-                SelectCurrentColor()
             End If
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
