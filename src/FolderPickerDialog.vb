@@ -143,6 +143,7 @@ Friend Class FolderPickerDialog
         Else
             SelectedStores = _Looper.GetStores
         End If
+        If SelectedStores Is Nothing Then SelectedStores = New FolderPicker.Selection
         If _Looper.ErrorOccured Then ErrorOccured = True
         AddToGrid(SelectedStores)
 
@@ -276,6 +277,7 @@ Friend Class FolderPickerDialog
             Dim item As FolderPicker.SelectionItem = Nothing
             Dim stores As Microsoft.VisualBasic.Collection = _Looper.LoadedStores
             Dim loadedstore As Redemption.RDOFolder = Nothing
+            Dim FirstNode As C1.Win.C1FlexGrid.Node = Nothing
 
             Dim ItemStack As New Stack(Of String)
             Dim items As Integer = 0
@@ -313,9 +315,10 @@ Friend Class FolderPickerDialog
                     rowidx = fg.FindRow(item.EntryID, 0, 2)
                     ' Keeps the smallest row index so the topmost default folder becomes the
                     ' current row.
-                    If _FirstDefaultSelectionRow = -1 OrElse rowidx < _FirstDefaultSelectionRow Then _FirstDefaultSelectionRow = rowidx
+                    If rowidx > -1 AndAlso (FirstNode Is Nothing OrElse rowidx < FirstNode.Row.SafeIndex) Then FirstNode = fg.GetNode(rowidx)
                 End If
             Next
+            If Not (FirstNode Is Nothing) Then _FirstDefaultSelectionRow = FirstNode.Row.SafeIndex
         Catch ex As Exception
             PrideTor.Log.WriteMsg(ex)
         Finally
@@ -395,7 +398,7 @@ Friend Class FolderPickerDialog
             ' Trash and junk are dropped only when they are level-1 rows pulled in through a
             ' checked store and not checked themselves, so a trash or junk folder the user ticks
             ' is kept.
-            If AddItem AndAlso FilterStores AndAlso Not (IsChecked) AndAlso Level = 1 Then
+            If AddItem AndAlso FilterStores AndAlso Not (IsChecked) AndAlso Level = 1 AndAlso Not (TopLevelFolder Is Nothing) Then
                 ls = Stores.Item(TopLevelFolder.StoreID)
                 If _IgnoreTrashFolder Then AddItem = Not (TopLevelFolder.EntryID = ls.DeletedItemsEntryId)
                 If AddItem AndAlso _IgnoreJunk Then AddItem = Not (TopLevelFolder.EntryID = ls.JunkEntryId)
@@ -706,6 +709,10 @@ Friend Class FolderPickerDialog
         Friend Function GetStores() As FolderPicker.Selection
             _Result = New FolderPicker.Selection
             _ErrorOccured = False
+            If _CurrentStores Is Nothing Then
+                _ErrorOccured = True
+                Return _Result
+            End If
             Dim last As Integer = _CurrentStores.Count
             ' Stores are read in chunks of _ChunkSize. Example: 250 stores with a chunk of 100
             ' read 1-100 and 101-200, then the chunk shrinks to 50 for 201-250 and the loop ends
