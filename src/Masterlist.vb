@@ -972,7 +972,7 @@ Friend Class Masterlist
 
             Dim x As Integer
 
-            RedimNewData(p2 - p1)
+            RedimNewData(p2 - p1 + 1)
 
             ' The range includes both ends: for ` color="3"`, p1 is the leading space and p2 the
             ' closing quote.
@@ -1417,7 +1417,7 @@ Friend Class Masterlist
                 VBODir.Create()
 
                 ' Ablegen
-                Dim BackupFilename As String = BackupFolderName & "BackupMasterlist_" & PrideTor.Convert.DateTimeToString(Now(), "yyyy-MM-dd-hh-mm")
+                Dim BackupFilename As String = BackupFolderName & "BackupMasterlist_" & PrideTor.Convert.DateTimeToString(Now(), "yyyy-MM-dd-HH-mm")
                 Dim TargetFilePath As String = BackupFilename & ".txt"
                 Dim VbofFile As PrideTor.File = New PrideTor.File(TargetFilePath)
 
