@@ -48,7 +48,7 @@ Friend Class MasterlistConverter
 
         If IsHex Then
             If data.Length > 0 Then
-                Dim a() As String = data.Split(" "c)
+                Dim a() As String = data.Split(New Char() {","c, " "c}, StringSplitOptions.RemoveEmptyEntries)
                 Dim b() As Byte = PrideTor.Convert.HexToByte(a)
                 ' Drops the last two bytes, the terminator taken in with the end marker, before
                 ' the bytes become text.
