@@ -67,25 +67,25 @@ Partial Friend Class PrideTor
                     ' field throws, which also skips the grid widths.
                     S = State.Split(",")
                     If S.Length = 5 Then
-                        Screen = Screen.FromControl(_Form)
-                        rScreen = Screen.WorkingArea
                         Left = CType(S(1), Int32)
                         Top = CType(S(2), Int32)
                         Width = CType(S(3), Int32)
                         Height = CType(S(4), Int32)
-                        If Left < 0 Then
-                            Left = 0
+                        Screen = Screen.FromRectangle(New Rectangle(Left, Top, Width, Height))
+                        rScreen = Screen.WorkingArea
+                        If Left < rScreen.Left Then
+                            Left = rScreen.Left
                         End If
                         ' Pulls the window back inside the working area: with width 800 in a
                         ' 1920-wide area, a saved Left of 1500 becomes 1120.
-                        If (Left + Width) > rScreen.Width Then
-                            Left = rScreen.Width - Width
+                        If (Left + Width) > rScreen.Right Then
+                            Left = rScreen.Right - Width
                         End If
-                        If Top < 0 Then
-                            Top = 0
+                        If Top < rScreen.Top Then
+                            Top = rScreen.Top
                         End If
-                        If (Top + Height) > rScreen.Height Then
-                            Top = rScreen.Height - Height
+                        If (Top + Height) > rScreen.Bottom Then
+                            Top = rScreen.Bottom - Height
                         End If
                         _LastLeft = Left
                         _LastTop = Top
@@ -100,6 +100,9 @@ Partial Friend Class PrideTor
                         ' SizeChanged clears it once the state change resizes the form, and
                         ' Finally clears it in any case.
                         _IgnoreState = True
+                        If _WinState = FormWindowState.Minimized Then
+                            _WinState = FormWindowState.Normal
+                        End If
                         ' The stored number is cast straight to FormWindowState, where 0 is
                         ' Normal, 1 Minimized and 2 Maximized.
                         _Form.WindowState = CType(_WinState, FormWindowState)
@@ -589,10 +592,10 @@ Partial Friend Class PrideTor
 
             Path = Path.Replace("\", "/")
 
-            ' Leading separators are dropped two characters at a time, so "\\Store\Inbox\Sub"
+            ' Leading separators are dropped one character at a time, so "\\Store\Inbox\Sub"
             ' becomes "Store/Inbox/Sub" and splits into a store name and two folder names.
             Do While Path.StartsWith("/")
-                Path = Path.Substring(2)
+                Path = Path.Substring(1)
             Loop
 
             If Path.Length = 0 Then
