@@ -133,7 +133,7 @@ Friend Class PrideTorLicenseForm
         ' Only an array is spread into the placeholders. With Nothing or a non-array value, msg is
         ' shown unchanged, including any braces.
         If (params IsNot Nothing AndAlso IsArray(params)) Then
-            msg = String.Format(msg, params)
+            msg = String.Format(msg, DirectCast(params, Object()))
         End If
         Display(msg, False)
         Return _Mail
