@@ -304,7 +304,7 @@ Partial Public Class QCCtrl
                 Case Keys.A
                     ' Ctrl+A selects every data row across all columns, starting below the fixed
                     ' header rows.
-                    If e.Control AndAlso fg.Rows > 0 Then fg.Select(fg.FixedRows, 0, fg.Rows - 1, fg.Cols - 1)
+                    If e.Control AndAlso fg.Rows > fg.FixedRows Then fg.Select(fg.FixedRows, 0, fg.Rows - 1, fg.Cols - 1)
                 Case Keys.Escape
                     If _ActiveSearch Then
                         ResetSearch(True)
@@ -316,8 +316,7 @@ Partial Public Class QCCtrl
                 Case Keys.Enter, Keys.Space
                 Case Else
                     If e.KeyValue >= Asc("0") AndAlso e.KeyValue <= Asc("9") OrElse _
-                       e.KeyValue >= Asc("A") AndAlso e.KeyValue <= Asc("Z") OrElse _
-                       e.KeyValue >= Asc("a") AndAlso e.KeyValue <= Asc("z") Then
+                       e.KeyValue >= Asc("A") AndAlso e.KeyValue <= Asc("Z") Then
 
                         ' The key's name in the Keys enum is used as the search text, so the A key
                         ' searches for "A". SuppressKeyPress keeps the grid from handling the key
