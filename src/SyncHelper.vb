@@ -851,10 +851,11 @@ Friend Class SyncHelper
 
               End If
 
-              ' When neither export nor import ran, the current state becomes the new baseline;
-              ' after either of them the baseline was already taken there.
+              ' When neither export nor import ran and no group export waits for the lock, the
+              ' current state becomes the new baseline; after either of them the baseline was
+              ' already taken there.
               If Not doQuit Then
-                If (Not didExport AndAlso Not didImport) Then
+                If (Not didExport AndAlso Not didImport) AndAlso (SC Is Nothing OrElse Not SC.HasChangedCategoryGroups) Then
                   Me.UpdateLastCategoryList()
                   Me.UpdateLastGroups()
                 End If
@@ -2349,6 +2350,7 @@ Friend Class SyncHelper
         doc.LoadXml(xml)
       Catch ex As Exception
         PrideTor.Log.WriteMsg(ex)
+        doc = Nothing
       End Try
 
       If doc Is Nothing Then
@@ -3261,7 +3263,7 @@ Friend Class SyncHelper
 
                       End Select
                     Next j
-                    If CatList.Name.Length > 0 Then
+                    If Not CatList.Name Is Nothing AndAlso CatList.Name.Length > 0 Then
                       Me.Append(CatList)
                     End If
 
