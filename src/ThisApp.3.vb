@@ -112,7 +112,11 @@ Partial Friend Class ThisApp
                 ' FolderSwitch clears the flag and applies the filter itself, so the filter is
                 ' not applied twice.
                 _IgnoreViewSwitch = True
-                _CatReminder.ExecuteForExplorer(_MsExplorer, True, False, False)
+                Try
+                    _CatReminder.ExecuteForExplorer(_MsExplorer, True, False, False)
+                Catch ex As Exception
+                    PrideTor.Log.WriteMsg(ex)
+                End Try
                 If _QCCtrl IsNot Nothing Then
                     ' _CurrentFolderMsgClass still holds the folder being left. The grouping
                     ' is stored under that message class, so all folders sharing a class share
@@ -120,6 +124,7 @@ Partial Friend Class ThisApp
                     ThisApp.Settings(_CurrentFolderMsgClass) = _QCCtrl.LastGroupSelected
                 End If
             Catch ex As Exception
+                PrideTor.Log.WriteMsg(ex)
             End Try
         End Sub
 
