@@ -132,6 +132,7 @@ Partial Friend Class frmMain
             Me._IgnoreChangeEvent = False
          End If
       Catch ex As Exception
+         Me._IgnoreChangeEvent = False
       End Try
    End Sub
 
@@ -160,6 +161,7 @@ Partial Friend Class frmMain
          If IsLocked Then IsLocked = Me._Categories.UnlockEdit
       Catch ex As Exception
          Me._BatchModeRuns = False
+         Me._Reading = False
          Log.WriteMsg(ex)
          If IsLocked Then IsLocked = Me._Categories.UnlockEdit
          Me.Cursor = Cursors.Default
@@ -187,6 +189,7 @@ Partial Friend Class frmMain
          If IsLocked Then IsLocked = Me._Categories.UnlockEdit
       Catch ex As Exception
          Me._BatchModeRuns = False
+         Me._Reading = False
          Log.WriteMsg(ex)
          If IsLocked Then IsLocked = Me._Categories.UnlockEdit
          Me.Cursor = Cursors.Default
