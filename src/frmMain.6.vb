@@ -184,8 +184,7 @@ Partial Friend Class frmMain
                     sResource = "Kategorien &zuweisen..."
                 Case 3120 'Menuctrl text Unassign categories
                     sResource = "Kategorien &entfernen..."
-                ' 3122 has no Case in the 13000 range. With the 10000 offset this number gives an
-                ' empty string.
+                ' 3122 is the delete-category task button text. Its English text sits at 13122.
                 Case 3122 'fTaskbtnDeleteCategory 
                     sResource = "Kategorien l" & ChrW(246) & "schen"
                 Case 3200 'Menuctrl text View
@@ -410,6 +409,8 @@ Partial Friend Class frmMain
                     sResource = "&Assign categories..."
                 Case 13120 'Menuctrl text Unassign categories
                     sResource = "&Unassign categories..."
+                Case 13122 'fTaskbtnDeleteCategory 
+                    sResource = "Delete categories"
                 Case 13200            'Menuctrl text View
                     sResource = "&View"
                 Case 13202 'Menuctrl text Filter settings
