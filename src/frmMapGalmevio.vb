@@ -116,15 +116,15 @@ Friend Class frmMapGalmevio
             _Categories.SkipRefreshAllQC = True
             _Categories.SkipUndoRedo = True
 
-            ' An error in one folder tree ends the loop, so the remaining top-level folders are
-            ' skipped. The flags are still restored and Save still runs.
-            Try
-                For i As Integer = 1 To _FirstLevelFolders.Count
+            ' An error in one folder tree is logged and the loop goes on with the next top-level
+            ' folder. The flags are still restored and Save still runs.
+            For i As Integer = 1 To _FirstLevelFolders.Count
+                Try
                     LoopFolders(_FirstLevelFolders(i), 1, New PrideTor.DataListUnique(";"))
-                Next
-            Catch ex As Exception
-                PrideTor.Log.WriteMsg(ex)
-            End Try
+                Catch ex As Exception
+                    PrideTor.Log.WriteMsg(ex)
+                End Try
+            Next
 
             _Categories.FireItemEvents = FireItemEventsSave
             _Categories.FireMemberEvents = FireMemberEventsSave
@@ -366,6 +366,8 @@ Friend Class frmMapGalmevio
                 If Integer.TryParse(Value.ToString(), lColor) Then
                     KeyFound = True
                     _Colors(i - 1) = New LevelColor(lColor, Key)
+                Else
+                    _Colors(i - 1) = New LevelColor(i, Key)
                 End If
             Next
         End If
