@@ -329,15 +329,15 @@ Class frmReplace
         ' changed value
         ' ----------------------------------------------
         If WithCount Then
-            ' Each search restarts one character after the previous hit. For the name "aaa" and
-            ' the search text "aa", the count is 2.
+            ' Each search restarts after the end of the previous hit. For the name "aaa" and
+            ' the search text "aa", the count is 1.
             i = obj.Name.IndexOf(_Find, StringComparison.OrdinalIgnoreCase)
 
             While i > -1
                 ' The function's return value serves as the counter, starting at 0. Without
                 ' WithCount it always returns 0.
                 ReplaceName = ReplaceName + 1
-                i = obj.Name.IndexOf(_Find, i + 1, StringComparison.OrdinalIgnoreCase)
+                i = obj.Name.IndexOf(_Find, i + _Find.Length, StringComparison.OrdinalIgnoreCase)
             End While
             ' A name with no occurrence left is not renamed and adds nothing to the total.
             If ReplaceName <> 0 Then
