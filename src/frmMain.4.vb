@@ -502,18 +502,13 @@ Partial Friend Class frmMain
                         ' halt syncronization state
                         SyncWorker = ThisApp.Application.SyncHelper
                         ' Sync stays halted while the mapping dialog is open, and is resumed after
-                        ' it returns.
+                        ' it returns or fails.
                         SyncWorker.SyncHalt()
                     End If
 
                     Using FM As New frmMapGalmevio
                         FM.Display(Me, Me)
                     End Using
-
-                    If SyncEnabled Then
-                        ' resume syncronization
-                        SyncWorker.SyncContinue()
-                    End If
                 End If
             End If
 
@@ -521,6 +516,8 @@ Partial Friend Class frmMain
             Log.WriteMsg(ex)
             MsgBox(ex.Message, MsgBoxStyle.Information)
         Finally
+            ' resume syncronization
+            If SyncEnabled Then SyncWorker.SyncContinue()
             ResetDragOperation()
         End Try
 
