@@ -179,7 +179,7 @@ Public Class MainDialogTests
 
     <Fact>
     Public Sub FindAndReplaceRenamesOneMatchOrAll()
-        Using s As New Session()
+        Using s As New Session(extraMasterlist:="<category name=""Zzz"" color=""1"" keyboardShortcut=""0"" guid=""{44444444-4444-4444-4444-444444444444}"" renameOnFirstUse=""0""/>")
             s.Open()
             s.Main.mnuFind.PerformClick()
             Dim fr As Form = WinApp.OpenForms.OfType(Of frmReplace)().Single()
@@ -191,8 +191,16 @@ Public Class MainDialogTests
             s.Dialogs.Answer("OK")
             Ctl(Of Button)(fr, "cmdReplaceAll").PerformClick()
             Pump()
-            Assert.Equal({"(No category)", "Blua", "Graan", "Rad"}, s.CatNames())
+            Assert.Equal({"(No category)", "Zzz", "Blua", "Graan", "Rad"}, s.CatNames())
             Assert.Contains(Words(ThisApp.GetResource(4022).Split("{"c)(0)), Words(s.Dialogs.Shown.Last()))
+            ' "zz" stands once in "Zzz" as Replace counts, not twice.
+            Ctl(Of ComboBox)(fr, "cboFind").Text = "zz"
+            Ctl(Of ComboBox)(fr, "cboReplace").Text = "z"
+            s.Dialogs.Answer("OK")
+            Ctl(Of Button)(fr, "cmdReplaceAll").PerformClick()
+            Pump()
+            Assert.Contains("zz", s.CatNames())
+            Assert.Contains(String.Format(ThisApp.GetResource(4022), 1), s.Dialogs.Shown.Last())
             fr.Close()
         End Using
     End Sub
@@ -305,6 +313,12 @@ Public Class MainDialogTests
                 IO.File.WriteAllText(reg, "Windows Registry Editor Version 5.00" & vbCrLf & vbCrLf & "[HKEY_CURRENT_USER\Software\Microsoft\Office\Outlook\Categories]" & vbCrLf & """MasterList""=""Regged""" & vbCrLf)
                 cats.ImportMasterlist(reg, notImported)
                 Assert.NotNull(cats.Item("Regged", True))
+                ' regedit writes a binary value as comma-separated hex bytes.
+                Dim hex As String = String.Join(",", Text.Encoding.Unicode.GetBytes("Hexed;Binary").Select(Function(b) b.ToString("x2")))
+                IO.File.WriteAllText(reg, "[HKEY_CURRENT_USER\Software\Microsoft\Office\Outlook\Categories]" & vbCrLf & """MasterList""=hex:" & hex & ",00,00" & vbCrLf)
+                cats.ImportMasterlist(reg, notImported)
+                Assert.NotNull(cats.Item("Hexed", True))
+                Assert.NotNull(cats.Item("Binary", True))
                 Dim many As String = Path.Combine(s.Host.Root, "many.txt")
                 IO.File.WriteAllLines(many, Enumerable.Range(1, 12).Select(Function(i) "Imported " & i.ToString("00")))
                 cats.ImportMasterlist(many, notImported)
