@@ -224,7 +224,7 @@ Friend Class AutoCategorizer
 			If Me._ExistingCategoriesRead = False Then Me.GetExistingCategories(Item)
 			Dim cats As Categories = ThisApp.Application.Categories
 			For i As Int32 = 1 To Me._ExistingCategories.Count
-				If cats.Item(Me._ExistingCategories.Item(i), False) IsNot Nothing Then Return True
+				If cats.Item(Me._ExistingCategories.Item(i), True) IsNot Nothing Then Return True
 			Next
 		End If
 		Return False

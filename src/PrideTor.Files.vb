@@ -474,8 +474,8 @@ Partial Friend Class PrideTor
         End Sub
 
         ''' <summary>
-        ''' Reading starts at the current stream position. After a Read, a Write with Append set to
-        ''' True continues at the end of the file.
+        ''' Reading starts at the current stream position. A Write with Append set to True
+        ''' continues at the end of the file.
         ''' </summary>
         Friend Function Read() As String
             Dim Msg As String = ""
@@ -487,9 +487,10 @@ Partial Friend Class PrideTor
         End Function
 
         Friend Sub Write(ByVal msg As String, Optional ByVal Append As Boolean = False)
-            ' SetLength(0) also moves the position back to 0, so a non-append Write replaces the
-            ' content.
-            If Not Append Then _Fs.SetLength(0)
+            ' The text of an earlier Write is flushed first. SetLength(0) also moves the position
+            ' back to 0, so a non-append Write replaces the content; an append goes to the end.
+            If Not _Sw Is Nothing Then _Sw.Flush()
+            If Append Then _Fs.Seek(0, SeekOrigin.End) Else _Fs.SetLength(0)
             _Sw = New StreamWriter(_Fs, System.Text.Encoding.Unicode)
             _Sw.Write(msg)
         End Sub

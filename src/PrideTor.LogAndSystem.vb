@@ -861,10 +861,12 @@ Partial Class PrideTor
                 ' The strings point into pBuffer, so the struct is read before anything else
                 ' touches the buffer.
                 Marshal.PtrToStructure(pBuffer, uncstr)
+                Marshal.FreeHGlobal(pBuffer)
                 ' create UNC name like "\\netname\appdata\"
                 Directory.QualifyPath(uncstr.UniversalName)
                 Return uncstr.UniversalName
             Else
+                Marshal.FreeHGlobal(pBuffer)
                 ' use given name
                 Dim sTmp As String = Path
                 Directory.QualifyPath(sTmp)

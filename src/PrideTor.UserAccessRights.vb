@@ -170,14 +170,14 @@ Partial Class PrideTor
         ResetRights()
       Else
           Dim access As AuthorizationRuleCollection
+          ResetRights()
           Try
               ' Includes both explicit and inherited rules. Identities come back as
               ' SecurityIdentifier, so they can be compared with pUser.User and with the group
               ' SIDs below.
               access = pFileInfo.GetAccessControl().GetAccessRules(True, True, GetType(SecurityIdentifier))
           Catch ex As UnauthorizedAccessException
-              ' If the ACL cannot be read, every flag keeps its current value and nothing is
-              ' reset.
+              ' If the ACL cannot be read, every flag stays cleared.
               Exit Sub
           End Try
           For i As Integer = 0 To access.Count - 1

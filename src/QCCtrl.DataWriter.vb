@@ -101,12 +101,12 @@ Partial Public Class QCCtrl
             Temp = CStr(obj.Categories)
             If Temp.Length > 0 Then
                 ' Commas are treated like semicolons before splitting. Names are trimmed and empty
-                ' pieces skipped, so "A, B;;C" yields A, B and C.
+                ' pieces and repeats skipped, so "A, B;;C, a" yields A, B and C.
                 Temp = CStr(obj.Categories).Replace(",", ";")
                 items = Split(Temp, ";")
                 For i = 0 To UBound(items)
                     strName = items(i).Trim
-                    If strName.Length > 0 Then
+                    If strName.Length > 0 AndAlso _Existing.Contains(strName) = False Then
                         Item = New QCCtrl.GridItem
                         Item.Name = strName
                         _Existing.Add(Item, strName)

@@ -408,7 +408,7 @@ Friend Class SyncHelper
     Dim i As Integer
     Dim cot As CategoryListItem
     With Cg.CategoryList
-      For i = 1 To Me._Categories.Count(False)
+      For i = 1 To Me._Categories.Count(True)
         cat = Me._Categories.Item(i, True)
         cot = cat.GetCategoryListItem
         .Append(cot)

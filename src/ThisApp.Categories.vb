@@ -269,7 +269,7 @@ Friend Class Categories
 
             If OldCategory.Name <> NewName Then
 
-                oTmp = Item(NewName, False)
+                oTmp = Item(NewName, True)
                 If oTmp IsNot Nothing Then
                     Throw New ThisApp.Exceptions.CategoryExistsException(NewName, Nothing)
                 End If
@@ -723,7 +723,7 @@ Friend Class Categories
                     If OCatlistItem.IsPrivate AndAlso Not AllowPrivateCategoryCreation Then
                         'Do not create categories
                     Else
-                        oCat = Item(OCatlistItem.Name, False)
+                        oCat = Item(OCatlistItem.Name, True)
                         If oCat IsNot Nothing Then
                             ' For existing categories, only color and shortcut are updated,
                             ' and -2 means keep the current value. Master list and private
@@ -979,7 +979,7 @@ Friend Class Categories
             ' name, and categories added as public leave the deleted-private list.
             For i As Integer = 1 To PendingAddedCats.Count
                 tItem = PendingAddedCats.Item(i)
-                oCat = Me.Item(tItem.Name, False)
+                oCat = Me.Item(tItem.Name, True)
                 If Not oCat Is Nothing Then
                     oCat.CategoryID = tItem.CategoryID
                 End If

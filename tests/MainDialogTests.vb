@@ -233,6 +233,49 @@ Public Class MainDialogTests
             s.Main.lstItemFilter.SetItemChecked(2, False)
             Pump()
             Assert.Equal("0", s.Main.fgCat.TextMatrix(s.CatRow("Blue"), 4))
+            ' A category the filter hides still counts: a rename to its name is refused, an
+            ' import sets its colour, and one saved while hidden gets its id.
+            s.Main.optInList.PerformClick()
+            s.SelectCat("Red")
+            s.Dialogs.Then(Sub(f)
+                               Ctl(Of TextBox)(f, "txtNew").Text = "Orphan"
+                               Ctl(Of Button)(f, "cmdOK").PerformClick()
+                               If f.Visible Then Ctl(Of Button)(f, "cmdCancel").PerformClick()
+                           End Sub)
+            s.Main.mnuEditCat.PerformClick()
+            Assert.Contains("Red", s.CatNames())
+            Dim cats As Categories = ThisApp.Application.Categories
+            Dim csv As String = Path.Combine(s.Host.Root, "list.csv")
+            IO.File.WriteAllText(csv, "Orphan;9;0;0")
+            cats.LockEdit(True)
+            Try
+                cats.ImportMasterlist(csv, 0)
+            Finally
+                cats.UnlockEdit()
+            End Try
+            Assert.Equal(9, cats.Item("Orphan", True).Color)
+            s.Dialogs.Then(Sub(f)
+                               Ctl(Of TextBox)(f, "txtNew").Text = "Fresh"
+                               Ctl(Of Button)(f, "cmdOK").PerformClick()
+                           End Sub)
+            s.Main.mnuNewCat.PerformClick()
+            s.Main.optNotInList.PerformClick()
+            s.Save()
+            Assert.NotEqual("", cats.Item("Fresh", True).CategoryID)
+            ' The filter stays on the list once the dialog is closed: new mail with a category of
+            ' the list is still skipped.
+            s.Main.Close()
+            With ThisApp.Settings
+                .DoAutoCat = True
+                .DoNotAutoCatIf = True
+                .DelayAutoCategorize = 0
+                .AutoCatForUnknownAddress.Data = "Red"
+            End With
+            ThisApp.Application.AutoCategorizeTurnOn()
+            Dim mail As New Ol.MailItem() With {.SenderEmailAddress = "stranger@nowhere.test", .Subject = "Has Green", .Categories = "Green", .Sent = True, .ReceivedTime = Now}
+            s.Host.Mailbox.DefaultStore.GetDefaultFolder(Ol.OlDefaultFolders.olFolderInbox).AddItem(mail)
+            Pump(1200)
+            Assert.Equal("Green", mail.Categories)
         End Using
     End Sub
 

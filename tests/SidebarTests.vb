@@ -314,6 +314,10 @@ Public Class SidebarTests
             Assert.Equal(CheckEnum.Unchecked, s.CheckOf("Blue"))
             Assert.Equal(-1, s.RowOf("Orphan"))
             Assert.False(s.Qc.tbCopyCategories.Enabled)
+            ' A check on an item naming a category twice keeps the name once.
+            s.SelectItems("Second")
+            s.ClickCheck("Green")
+            Assert.Equal("blue, Orphan, Green", s.Item("Second").Categories)
         End Using
     End Sub
 
