@@ -247,12 +247,7 @@ Public Class MainDialogTests
             Dim cats As Categories = ThisApp.Application.Categories
             Dim csv As String = Path.Combine(s.Host.Root, "list.csv")
             IO.File.WriteAllText(csv, "Orphan;9;0;0")
-            cats.LockEdit(True)
-            Try
-                cats.ImportMasterlist(csv, 0)
-            Finally
-                cats.UnlockEdit()
-            End Try
+            s.Import(csv)
             Assert.Equal(9, cats.Item("Orphan", True).Color)
             s.Dialogs.Then(Sub(f)
                                Ctl(Of TextBox)(f, "txtNew").Text = "Fresh"
@@ -272,8 +267,7 @@ Public Class MainDialogTests
                 .AutoCatForUnknownAddress.Data = "Red"
             End With
             ThisApp.Application.AutoCategorizeTurnOn()
-            Dim mail As New Ol.MailItem() With {.SenderEmailAddress = "stranger@nowhere.test", .Subject = "Has Green", .Categories = "Green", .Sent = True, .ReceivedTime = Now}
-            s.Host.Mailbox.DefaultStore.GetDefaultFolder(Ol.OlDefaultFolders.olFolderInbox).AddItem(mail)
+            Dim mail = SettingsTests.Deliver(s.Host, "stranger@nowhere.test", "Has Green", "Green")
             Pump(1200)
             Assert.Equal("Green", mail.Categories)
         End Using
@@ -382,12 +376,7 @@ Public Class MainDialogTests
             Assert.DoesNotContain(0, before)
             Dim reg As String = Path.Combine(s.Host.Root, "list.reg")
             IO.File.WriteAllText(reg, "[HKEY_CURRENT_USER\Software\Microsoft\Office\Outlook\Categories]" & vbCrLf & """MasterList""=""Zeta;Supplier;Important""" & vbCrLf)
-            cats.LockEdit(True)
-            Try
-                cats.ImportMasterlist(reg, 0)
-            Finally
-                cats.UnlockEdit()
-            End Try
+            s.Import(reg)
             Assert.NotNull(cats.Item("Zeta", True))
             Assert.Equal(before, {cats.Item("Supplier", True).ShortCut, cats.Item("Important", True).ShortCut})
         End Using
@@ -625,6 +614,17 @@ Public Class MainDialogTests
                              Ctl(Of Button)(f, "cmdOK").PerformClick()
                          End Sub)
             Main.mnuEditCat.PerformClick()
+        End Sub
+
+        ''' <summary>What Tools ▸ Category List ▸ Import does with the chosen file (the file dialog is Mono's own window).</summary>
+        Friend Sub Import(file As String)
+            Dim cats As Categories = ThisApp.Application.Categories
+            cats.LockEdit(True)
+            Try
+                cats.ImportMasterlist(file, 0)
+            Finally
+                cats.UnlockEdit()
+            End Try
         End Sub
 
         Friend Function ItemSubjects() As String()

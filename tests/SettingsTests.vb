@@ -327,7 +327,7 @@ Public Class SettingsTests
     End Sub
 
     ''' <summary>A new mail put into the Inbox as the stand-in's "Deliver New Mail" does (Items.ItemAdd).</summary>
-    Private Shared Function Deliver(host As AddinHost, sender As String, subject As String, Optional categories As String = "", Optional received As Date? = Nothing) As Ol.MailItem
+    Friend Shared Function Deliver(host As AddinHost, sender As String, subject As String, Optional categories As String = "", Optional received As Date? = Nothing) As Ol.MailItem
         Dim mail As New Ol.MailItem()
         mail.SenderName = sender
         mail.SenderEmailAddress = sender
