@@ -189,10 +189,12 @@ Public Class SyncTests
             WaitTicks(5)
             Dim temp = ThisApp.Settings.SyncData.LocalDownloadPath
             Directory.CreateDirectory(temp)
-            File.WriteAllText(temp & "Categories [50].xml", "not a list")
-            File.WriteAllText(temp & "Export [50].xml", "<other/>")
             Dim invalid = temp & "invalid"
-            Assert.True(WaitFor(Function() Directory.Exists(invalid) AndAlso Directory.GetFiles(invalid).Length = 2))
+            ' One after the other: the import and the export side each take the next free name in invalid.
+            File.WriteAllText(temp & "Categories [50].xml", "not a list")
+            Assert.True(WaitFor(Function() Directory.Exists(invalid) AndAlso Directory.GetFiles(invalid).Length = 1))
+            File.WriteAllText(temp & "Export [50].xml", "<other/>")
+            Assert.True(WaitFor(Function() Directory.GetFiles(invalid).Length = 2))
             Assert.Equal({"<other/>", "not a list"}, Directory.GetFiles(invalid).Select(Function(f) File.ReadAllText(f)).OrderBy(Function(t) t))
             Assert.False(File.Exists(temp & "Categories [50].xml"))
             Assert.NotEqual(SyncWorker.SyncState.Off, ThisApp.Application.SyncHelper.CurrentSyncState)
